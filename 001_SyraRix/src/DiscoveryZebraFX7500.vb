@@ -1,0 +1,29 @@
+Imports System.Net
+Imports System.ServiceModel
+Imports System.ServiceModel.Discovery
+Imports System.Xml
+
+Public Class DiscoveryZebraFX7500
+    Public Shared Function SendDiscovery() As List(Of System.Net.IPAddress)
+        Dim l As New List(Of IPAddress)
+
+        Dim discoveryClient As New DiscoveryClient(New UdpDiscoveryEndpoint(DiscoveryVersion.WSDiscoveryApril2005))
+        Dim findCriteria As New FindCriteria()
+
+        ' Only endpoints that advertise the ISO 24791-3 reader management contract will
+        ' answer.
+        findCriteria.ContractTypeNames.Add(New XmlQualifiedName("ISO24791-3", "http://standards.iso.org/iso/24791-3/2009/rdmp"))
+        ' Find blocks until the search duration elapses, which defaults to 20 seconds.
+        Dim findResponse As FindResponse = discoveryClient.Find(findCriteria)
+
+        For Each metadata As EndpointDiscoveryMetadata In findResponse.Endpoints
+            For Each listeningAddress As Uri In metadata.ListenUris
+                ' The host must be a literal IP address, or Parse throws. One entry is added
+                ' per listen URI.
+                l.Add(IPAddress.Parse(listeningAddress.Host))
+            Next
+        Next
+
+        Return l
+    End Function
+End Class
