@@ -8,9 +8,9 @@ Imports System.Net.Sockets
 Public Class S8600Discovery
 
 #Region "Constants"
-    Private Const CONFIG_FLAG_OLD As String = "NET_MODULE_COMM"
+    Friend Const CONFIG_FLAG_OLD As String = "NET_MODULE_COMM"
 
-    Private Const CONFIG_FLAG_NEW As String = "CH9121_CFG_FLAG"
+    Friend Const CONFIG_FLAG_NEW As String = "CH9121_CFG_FLAG"
 #End Region
 
 #Region "Member Variables"
