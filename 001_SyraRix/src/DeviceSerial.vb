@@ -1,0 +1,97 @@
+Imports System.ComponentModel
+Imports System.IO.Ports
+Imports Valtatia.Logging
+
+<ScannerDevice("Serial Scanner"), Description("Receives scans from a cordless scanner's cradle on a serial port.")>
+Public Class DeviceSerial
+    Inherits Device
+
+    Private m_sdcsConfig As ScanDeviceConfigSerial
+    Public Overrides Property ScanDeviceConfig() As ScanDeviceConfig
+        Get
+            Return m_sdcsConfig
+        End Get
+        Set(ByVal Value As ScanDeviceConfig)
+            m_sdcsConfig = DirectCast(Value, ScanDeviceConfigSerial)
+        End Set
+    End Property
+
+    Private m_spPort As SerialPort
+
+    Public Overrides Function OpenDevice() As Threading.Tasks.Task
+        CloseDevice()
+
+        m_spPort = New SerialPort(m_sdcsConfig.ComPort, m_sdcsConfig.BaudRate, m_sdcsConfig.Parity, m_sdcsConfig.DataBits, m_sdcsConfig.StopBits)
+        m_spPort.NewLine = vbCr
+        m_spPort.DtrEnable = m_sdcsConfig.DsrDtr
+        If m_sdcsConfig.RtsCts AndAlso m_sdcsConfig.XOnXOff Then
+            m_spPort.Handshake = Handshake.RequestToSendXOnXOff
+        ElseIf m_sdcsConfig.RtsCts Then
+            m_spPort.Handshake = Handshake.RequestToSend
+        ElseIf m_sdcsConfig.XOnXOff Then
+            m_spPort.Handshake = Handshake.XOnXOff
+        End If
+        AddHandler m_spPort.DataReceived, AddressOf OnDataReceived
+        m_spPort.Open()
+
+        Log.LogInfo("Opened serial scanner on " & m_sdcsConfig.ComPort, Nothing)
+        m_spPort.WriteLine(String.Format(".iv -n -o {0}", m_sdcsConfig.TXPower))
+
+        Return Threading.Tasks.Task.CompletedTask
+    End Function
+
+    Public Overrides Function CloseDevice() As Threading.Tasks.Task
+        If m_spPort IsNot Nothing Then
+            RemoveHandler m_spPort.DataReceived, AddressOf OnDataReceived
+            m_spPort.Dispose()
+            m_spPort = Nothing
+        End If
+
+        Return Threading.Tasks.Task.CompletedTask
+    End Function
+
+    Public Overrides Function ConfigureDevice(ByVal fOwner As IWin32Window) As Threading.Tasks.Task(Of Boolean)
+        Using frmConfig As New frmDeviceSerialConfig
+            frmConfig.ScanDeviceConfig = m_sdcsConfig
+            If frmConfig.ShowDialog(fOwner) = DialogResult.OK Then
+                m_sdcsConfig = DirectCast(frmConfig.ScanDeviceConfig, ScanDeviceConfigSerial)
+
+                Return Threading.Tasks.Task.FromResult(True)
+            End If
+        End Using
+        Return Threading.Tasks.Task.FromResult(False)
+    End Function
+
+    ''' <summary>
+    ''' Each complete line is one reply; a scan is "EP: " and 24 hex digits, anything else is
+    ''' ignored.
+    ''' </summary>
+    Private Sub OnDataReceived(sender As Object, e As SerialDataReceivedEventArgs)
+        Try
+            Dim spPort As SerialPort = DirectCast(sender, SerialPort)
+
+            Do While spPort.IsOpen AndAlso spPort.BytesToRead > 0
+                Dim strLine As String = spPort.ReadLine().Replace(vbLf, "")
+
+                If strLine.StartsWith("EP: ") AndAlso strLine.Length = 28 Then
+                    Dim abytEPC() As Byte = Nothing
+
+                    Try
+                        abytEPC = HexStringToBytes(strLine.Substring(4))
+                    Catch
+                        'Poorly-formed scan - ignore
+                    End Try
+
+                    If abytEPC IsNot Nothing Then EmitTag(abytEPC)
+                End If
+            Loop
+        Catch ex As Exception
+            Log.LogDebug("Serial scanner read failed", ex)
+        End Try
+    End Sub
+
+    Protected Overrides Sub OnDispose()
+        CloseDevice()
+    End Sub
+
+End Class
