@@ -110,7 +110,8 @@ Public Class HotkeyManager
         Private m_blnDisposed As Boolean
 
         Public Sub New()
-            CreateHandle(New CreateParams)
+            ' A caption is given because Mono's X11 driver cannot create a window without one.
+            CreateHandle(New CreateParams With {.Caption = String.Empty})
             AddHandler Application.ApplicationExit, AddressOf Me.Application_ApplicationExit
         End Sub
 

@@ -47,7 +47,7 @@ Partial Class frmStatsDisplay
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(200, 56)
+        Me.ClientSize = New System.Drawing.Size(220, 60)
         Me.ControlBox = False
         Me.Controls.Add(Me.lblTagsVisible)
         Me.Controls.Add(Me.lblTagsEmitted)
