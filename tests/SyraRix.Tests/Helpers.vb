@@ -1,0 +1,184 @@
+Imports System.Diagnostics
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A stand-in device (stubs/Devices) or another helper program, run for one test.
+''' </summary>
+Public Class DeviceProcess
+    Implements IDisposable
+
+    Private ReadOnly m_pProcess As Process
+    Private ReadOnly m_lstOutput As New List(Of String)
+
+    Public Sub New(strFile As String, strArguments As String, Optional strWaitFor As String = "READY")
+        Dim psiStart As New ProcessStartInfo(strFile, strArguments) With {
+            .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        m_pProcess = Process.Start(psiStart)
+        AddHandler m_pProcess.OutputDataReceived, AddressOf OnOutput
+        AddHandler m_pProcess.ErrorDataReceived, AddressOf OnOutput
+        m_pProcess.BeginOutputReadLine()
+        m_pProcess.BeginErrorReadLine()
+        If strWaitFor IsNot Nothing Then Assert.True(WaitForOutput(strWaitFor), "no " & strWaitFor & " from " & strArguments & ": " & String.Join("; ", Output))
+    End Sub
+
+    Private Sub OnOutput(sender As Object, e As DataReceivedEventArgs)
+        If e.Data Is Nothing Then Return
+        SyncLock m_lstOutput
+            m_lstOutput.Add(e.Data)
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Starts a device stand-in: Devices.exe with the given arguments.
+    ''' </summary>
+    Public Shared Function Device(strArguments As String) As DeviceProcess
+        Return New DeviceProcess("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices.exe") & " " & strArguments)
+    End Function
+
+    Public ReadOnly Property Output As String()
+        Get
+            SyncLock m_lstOutput
+                Return m_lstOutput.ToArray()
+            End SyncLock
+        End Get
+    End Property
+
+    Public ReadOnly Property HasExited As Boolean
+        Get
+            Return m_pProcess.HasExited
+        End Get
+    End Property
+
+    Public Function WaitForOutput(strText As String, Optional intTimeoutMs As Integer = 15000) As Boolean
+        Return WaitUntil(Function() Output.Any(Function(l) l.Contains(strText)), intTimeoutMs)
+    End Function
+
+    Public Sub SendLine(strLine As String)
+        m_pProcess.StandardInput.WriteLine(strLine)
+        m_pProcess.StandardInput.Flush()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            If Not m_pProcess.HasExited Then m_pProcess.Kill()
+            m_pProcess.WaitForExit(5000)
+        Catch
+        End Try
+    End Sub
+
+    Public Shared Function WaitUntil(fCondition As Func(Of Boolean), Optional intTimeoutMs As Integer = 15000) As Boolean
+        Dim swWatch As Stopwatch = Stopwatch.StartNew()
+        Do Until fCondition()
+            If swWatch.ElapsedMilliseconds > intTimeoutMs Then Return False
+            Thread.Sleep(50)
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' A free TCP port on 127.0.0.1.
+    ''' </summary>
+    Public Shared Function FreePort() As Integer
+        Dim tlListener As New TcpListener(IPAddress.Loopback, 0)
+        tlListener.Start()
+        Dim intPort As Integer = CType(tlListener.LocalEndpoint, IPEndPoint).Port
+        tlListener.Stop()
+        Return intPort
+    End Function
+End Class
+
+''' <summary>
+''' A serial line between two programs: a pty pair from socat, linked at two paths.
+''' </summary>
+Public Class SerialPair
+    Implements IDisposable
+
+    Public ReadOnly Property PortA As String
+    Public ReadOnly Property PortB As String
+    Private ReadOnly m_dpSocat As DeviceProcess
+
+    Public Sub New()
+        Dim strBase As String = Path.Combine(Path.GetTempPath(), "syrarix-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        PortA = strBase & "-a"
+        PortB = strBase & "-b"
+        m_dpSocat = New DeviceProcess("socat", String.Format("-d -d pty,raw,echo=0,link={0} pty,raw,echo=0,link={1}", PortA, PortB), "starting data transfer loop")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_dpSocat.Dispose()
+    End Sub
+End Class
+
+''' <summary>
+''' Records what an ApplicationMessenger raises, from any thread.
+''' </summary>
+Public Class MessengerRecorder
+    Implements IDisposable
+
+    Public WithEvents Messenger As New ApplicationMessenger()
+    Public ReadOnly Scans As New List(Of Byte())
+    Public ReadOnly Events As New List(Of String)
+    Public ReadOnly Statuses As New List(Of ReaderStatusEnum)
+    Public LastTagList As Tag() = {}
+
+    Private Sub OnTagScanned(sender As Object, e As TagScannedEventArgs) Handles Messenger.TagScanned
+        SyncLock Scans
+            Scans.Add(e.TagID)
+        End SyncLock
+    End Sub
+
+    Private Sub OnTagListUpdated(sender As Object, e As TagListUpdatedEventArgs) Handles Messenger.TagListUpdated
+        LastTagList = e.Tags
+    End Sub
+
+    Private Sub OnStatus(sender As Object, e As ReaderStatusEventArgs) Handles Messenger.ReaderStatusUpdated
+        SyncLock Statuses
+            Statuses.Add(e.ReaderStatus)
+        End SyncLock
+    End Sub
+
+    Private Sub OnConnectionSettingsChanged(sender As Object, e As EventArgs) Handles Messenger.ConnectionSettingsChanged
+        SyncLock Events : Events.Add("ConnectionSettingsChanged") : End SyncLock
+    End Sub
+
+    Private Sub OnScanParamsChanged(sender As Object, e As EventArgs) Handles Messenger.ScanParamsChanged
+        SyncLock Events : Events.Add("ScanParamsChanged") : End SyncLock
+    End Sub
+
+    Private Sub OnOutputFormatSettingsChanged(sender As Object, e As EventArgs) Handles Messenger.OutputFormatSettingsChanged
+        SyncLock Events : Events.Add("OutputFormatSettingsChanged") : End SyncLock
+    End Sub
+
+    Private Sub OnKeyboardOutputSettingsChanged(sender As Object, e As EventArgs) Handles Messenger.KeyboardOutputSettingsChanged
+        SyncLock Events : Events.Add("KeyboardOutputSettingsChanged") : End SyncLock
+    End Sub
+
+    Private Sub OnAdvantexSettingsChanged(sender As Object, e As EventArgs) Handles Messenger.AdvantexSettingsChanged
+        SyncLock Events : Events.Add("AdvantexSettingsChanged") : End SyncLock
+    End Sub
+
+    Private Sub OnFileOutputSettingsChanged(sender As Object, e As EventArgs) Handles Messenger.FileOutputSettingsChanged
+        SyncLock Events : Events.Add("FileOutputSettingsChanged") : End SyncLock
+    End Sub
+
+    Private Sub OnHotKeyChanged(sender As Object, e As EventArgs) Handles Messenger.HotKeyChanged
+        SyncLock Events : Events.Add("HotKeyChanged") : End SyncLock
+    End Sub
+
+    Public Function ScanCount(strHex As String) As Integer
+        SyncLock Scans
+            Return Scans.Where(Function(s) BytesToHexString(s) = strHex).Count()
+        End SyncLock
+    End Function
+
+    Public Function HasStatus(rseStatus As ReaderStatusEnum) As Boolean
+        SyncLock Statuses
+            Return Statuses.Contains(rseStatus)
+        End SyncLock
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Messenger.Dispose()
+    End Sub
+End Class
