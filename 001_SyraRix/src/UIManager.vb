@@ -38,6 +38,9 @@ Public Class UIManager
         m_tTagMonitorThread = New Threading.Thread(AddressOf Me.TagMonitorThread)
         m_tTagMonitorThread.Name = "Tag Monitor Thread"
         m_tTagMonitorThread.SetApartmentState(Threading.ApartmentState.STA)
+        ' Background, so that the process can end even where Application.Exit stops only the
+        ' calling thread's message loop, as under Mono.
+        m_tTagMonitorThread.IsBackground = True
         m_tTagMonitorThread.Start()
 
         m_amMessenger = New ApplicationMessenger
