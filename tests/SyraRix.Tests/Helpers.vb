@@ -1,4 +1,4 @@
-Imports System.Diagnostics
+
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -182,3 +182,50 @@ Public Class MessengerRecorder
         Messenger.Dispose()
     End Sub
 End Class
+
+''' <summary>
+''' A thread with a Windows Forms message loop, for the parts that need one.
+''' </summary>
+Public Class UiThread
+    Implements IDisposable
+
+    Private m_cControl As Control
+
+    Public Sub New()
+        Dim mreReady As New ManualResetEvent(False)
+        Dim tThread As New Thread(
+            Sub()
+                m_cControl = New Control()
+                m_cControl.CreateControl()
+                Dim hwndForce As IntPtr = m_cControl.Handle
+                mreReady.Set()
+                Application.Run()
+            End Sub) With {.IsBackground = True}
+        tThread.SetApartmentState(ApartmentState.STA)
+        tThread.Start()
+        mreReady.WaitOne()
+    End Sub
+
+    Public Function Invoke(Of T)(fWork As Func(Of T)) As T
+        Return DirectCast(m_cControl.Invoke(fWork), T)
+    End Function
+
+    Public Sub Run(aWork As Action)
+        m_cControl.Invoke(aWork)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_cControl.BeginInvoke(New MethodInvoker(Sub() Application.ExitThread()))
+    End Sub
+End Class
+
+''' <summary>
+''' Runs xdotool on the test display.
+''' </summary>
+Public Module XDo
+    Public Sub Run(strArguments As String)
+        Using pXdotool = Process.Start(New ProcessStartInfo("xdotool", strArguments) With {.UseShellExecute = False})
+            pXdotool.WaitForExit(5000)
+        End Using
+    End Sub
+End Module

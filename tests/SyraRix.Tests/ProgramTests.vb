@@ -1,0 +1,127 @@
+''' <summary>
+''' The program's start, and the rules that its jobs rest on.
+''' </summary>
+Public Class ProgramTests
+
+    ''' <summary>
+    ''' Calls the reader base class's tag rules directly.
+    ''' </summary>
+    Private Class TestReader
+        Inherits Reader
+
+        Public Overrides Sub Begin()
+        End Sub
+
+        Public Sub Seen(abytTagID As Byte())
+            OnTagSeen(abytTagID, 1)
+        End Sub
+
+        Public Sub LoopComplete()
+            OnScanLoopComplete()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub StartsUnderXvfbAndRunsUntilExitIsChosenInTheTrayMenu()
+        Using dpProgram As New DeviceProcess("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SyraRix.exe"), Nothing)
+            Thread.Sleep(6000)
+            Assert.False(dpProgram.HasExited, String.Join("; ", dpProgram.Output))
+
+            ' The tray icon is the first in the system tray at the top left; Exit is the menu's
+            ' last item.
+            Assert.True(DeviceProcess.WaitUntil(
+                Function()
+                    XDo.Run("mousemove 14 10 click 3")
+                    Thread.Sleep(1500)
+                    XDo.Run("mousemove 70 102 click 1")
+                    Return DeviceProcess.WaitUntil(Function() dpProgram.HasExited, 4000)
+                End Function, 60000), "the program did not exit from its tray menu")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ATagSeenTwiceIsScannedOnceDecaysAndDropsOutAfterItsLifetime()
+        modMain.Settings = New clsSettings()
+
+        Using mrRecorder As New MessengerRecorder(), trReader As New TestReader() With {.TagLifetime = 600}
+            trReader.Seen({1, 2, 3})
+            trReader.Seen({1, 2, 3})
+            trReader.LoopComplete()
+            Assert.Equal(1, mrRecorder.ScanCount("010203"))
+            Assert.Single(mrRecorder.LastTagList)
+
+            Thread.Sleep(300)
+            trReader.LoopComplete()
+            Assert.InRange(mrRecorder.LastTagList(0).ExpireDecay, 0.2F, 0.7F)
+
+            Thread.Sleep(400)
+            trReader.LoopComplete()
+            Assert.Empty(mrRecorder.LastTagList)
+
+            trReader.Seen({1, 2, 3})
+            Assert.Equal(2, mrRecorder.ScanCount("010203"))
+
+            modMain.Settings.EnableScanner = False
+            trReader.Seen({4, 5, 6})
+            trReader.LoopComplete()
+            Assert.Empty(mrRecorder.LastTagList)
+            Assert.Equal(0, mrRecorder.ScanCount("040506"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormatsTagsAndTaggedStrings()
+        Assert.Equal("00000000000000000001", FormatTag(HexStringToBytes("E28011700000000000000001"), OutputFormatEnum.Format16H20D))
+        Assert.Equal("18446744073709551615", FormatTag(HexStringToBytes("E280FFFFFFFFFFFFFFFFFFFF"), OutputFormatEnum.Format16H20D))
+        Assert.Equal("E28011700000000000000001", FormatTag(HexStringToBytes("E280 1170 0000 0000 0000 0001"), OutputFormatEnum.FormatHex))
+        Assert.Equal("[" & vbTab & "x" & vbCr & "]", ParseTaggedString("[{TAB}x{CR}]"))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreSavedAndLoadedBackWithTheBackupUsedWhenTheMainFileIsUnreadable()
+        Dim strMain As String = Path.Combine(clsSettings.AppDataPath, "settings.xml")
+        Dim sdcsSerial As New ScanDeviceConfigSerial() With {.Name = "Cradle", .ComPort = "/dev/ttyS3", .BaudRate = 9600, .DataBits = 7,
+            .Parity = IO.Ports.Parity.Even, .StopBits = IO.Ports.StopBits.Two, .RtsCts = True, .XOnXOff = True, .TXPower = 15}
+        Dim csSaved As New clsSettings() With {.ReaderType = ReaderTypeEnum.ZebraFX7500, .ReaderHost = "10.1.2.3", .TagSuffix = "{TAB}", .HotKeyKey = Keys.F9}
+        csSaved.AntennaEnabled(2) = True
+        csSaved.ScanDevices.Add(sdcsSerial)
+        csSaved.SaveSettings()
+
+        For Each csLoaded As clsSettings In {clsSettings.LoadSettings(), CorruptMainFileAndLoad(strMain)}
+            Assert.Equal(ReaderTypeEnum.ZebraFX7500, csLoaded.ReaderType)
+            Assert.Equal("10.1.2.3", csLoaded.ReaderHost)
+            Assert.Equal("{TAB}", csLoaded.TagSuffix)
+            Assert.Equal(Keys.F9, csLoaded.HotKeyKey)
+            Assert.Equal({False, False, True, False}, csLoaded.AntennaEnabled)
+            Dim sdcsLoaded = Assert.IsType(Of ScanDeviceConfigSerial)(Assert.Single(csLoaded.ScanDevices))
+            Assert.Equal({"Cradle", "/dev/ttyS3", "9600", "7", "Even", "Two", "True", "False", "True", "15"},
+                         {sdcsLoaded.Name, sdcsLoaded.ComPort, sdcsLoaded.BaudRate, sdcsLoaded.DataBits, sdcsLoaded.Parity, sdcsLoaded.StopBits, sdcsLoaded.RtsCts, sdcsLoaded.DsrDtr, sdcsLoaded.XOnXOff, sdcsLoaded.TXPower}.Select(Function(o) o.ToString()).ToArray())
+        Next
+
+        Call New clsSettings().SaveSettings()
+    End Sub
+
+    Private Shared Function CorruptMainFileAndLoad(strMain As String) As clsSettings
+        File.WriteAllText(strMain, "<Settings><ReaderHost>")
+        Return clsSettings.LoadSettings()
+    End Function
+
+    <Fact>
+    Public Sub StatisticsCountATagSeenThreeTimesAsOne()
+        modMain.Settings = New clsSettings()
+
+        Using uiThread As New UiThread()
+            Dim smStats As StatsManager = uiThread.Invoke(Function() New StatsManager())
+
+            For Each strTag As String In {"0102", "0102", "0102", "0304"}
+                ApplicationMessenger.DispatchSharedTagScanned(HexStringToBytes(strTag), 0)
+            Next
+            ApplicationMessenger.DispatchSharedTagListUpdated({New Tag({1, 2}, 0)})
+
+            Assert.Equal(2, smStats.TagsEmitted)
+            Assert.Equal(1, smStats.TagsVisible)
+            uiThread.Run(Sub() smStats.Dispose())
+        End Using
+    End Sub
+
+End Class
