@@ -17,6 +17,8 @@ Public Class DeviceSerial
     End Property
 
     Private m_spPort As SerialPort
+    Private m_abytReceiveBuffer(63) As Byte
+    Private m_sbReceiveBuffer As New System.Text.StringBuilder
 
     Public Overrides Function OpenDevice() As Threading.Tasks.Task
         CloseDevice()
@@ -31,8 +33,8 @@ Public Class DeviceSerial
         ElseIf m_sdcsConfig.XOnXOff Then
             m_spPort.Handshake = Handshake.XOnXOff
         End If
-        AddHandler m_spPort.DataReceived, AddressOf OnDataReceived
         m_spPort.Open()
+        m_spPort.BaseStream.BeginRead(m_abytReceiveBuffer, 0, m_abytReceiveBuffer.Length, AddressOf SerialAsyncReadCallback, m_spPort)
 
         Log.LogInfo("Opened serial scanner on " & m_sdcsConfig.ComPort, Nothing)
         m_spPort.WriteLine(String.Format(".iv -n -o {0}", m_sdcsConfig.TXPower))
@@ -42,7 +44,6 @@ Public Class DeviceSerial
 
     Public Overrides Function CloseDevice() As Threading.Tasks.Task
         If m_spPort IsNot Nothing Then
-            RemoveHandler m_spPort.DataReceived, AddressOf OnDataReceived
             m_spPort.Dispose()
             m_spPort = Nothing
         End If
@@ -63,31 +64,45 @@ Public Class DeviceSerial
     End Function
 
     ''' <summary>
-    ''' Each complete line is one reply; a scan is "EP: " and 24 hex digits, anything else is
-    ''' ignored.
+    ''' Reads go on until the port is closed. Each complete line, ended by CR, is one reply; a scan
+    ''' is "EP: " and 24 hex digits, anything else is ignored.
     ''' </summary>
-    Private Sub OnDataReceived(sender As Object, e As SerialDataReceivedEventArgs)
+    Private Sub SerialAsyncReadCallback(ByVal ar As IAsyncResult)
+        Dim spPort As SerialPort = DirectCast(ar.AsyncState, SerialPort)
+
         Try
-            Dim spPort As SerialPort = DirectCast(sender, SerialPort)
+            Dim intBytesRead As Integer = spPort.BaseStream.EndRead(ar)
+            m_sbReceiveBuffer.Append(System.Text.Encoding.ASCII.GetString(m_abytReceiveBuffer, 0, intBytesRead))
 
-            Do While spPort.IsOpen AndAlso spPort.BytesToRead > 0
-                Dim strLine As String = spPort.ReadLine().Replace(vbLf, "")
+            Dim strBuffer As String = m_sbReceiveBuffer.ToString()
+            Dim intEnd As Integer = strBuffer.LastIndexOf(vbCr)
 
-                If strLine.StartsWith("EP: ") AndAlso strLine.Length = 28 Then
-                    Dim abytEPC() As Byte = Nothing
+            If intEnd >= 0 Then
+                m_sbReceiveBuffer.Remove(0, intEnd + 1)
 
-                    Try
-                        abytEPC = HexStringToBytes(strLine.Substring(4))
-                    Catch
-                        'Poorly-formed scan - ignore
-                    End Try
+                For Each strLine As String In strBuffer.Substring(0, intEnd).Replace(vbLf, "").Split(CChar(vbCr))
+                    ProcessReaderLine(strLine)
+                Next
+            End If
 
-                    If abytEPC IsNot Nothing Then EmitTag(abytEPC)
-                End If
-            Loop
+            spPort.BaseStream.BeginRead(m_abytReceiveBuffer, 0, m_abytReceiveBuffer.Length, AddressOf SerialAsyncReadCallback, spPort)
         Catch ex As Exception
-            Log.LogDebug("Serial scanner read failed", ex)
+            Log.LogDebug("Serial scanner reading stopped", ex)
         End Try
+    End Sub
+
+    Private Sub ProcessReaderLine(ByVal strLine As String)
+        Dim abytEPC() As Byte = Nothing
+
+        If strLine.StartsWith("EP: ") AndAlso strLine.Length = 28 Then
+            Try
+                abytEPC = HexStringToBytes(strLine.Substring(4))
+            Catch
+                'Poorly-formed scan - ignore
+            End Try
+        End If
+
+        If abytEPC IsNot Nothing Then EmitTag(abytEPC)
     End Sub
 
     Protected Overrides Sub OnDispose()

@@ -210,6 +210,17 @@ Public Class UiThread
         Return DirectCast(m_cControl.Invoke(fWork), T)
     End Function
 
+    ''' <summary>
+    ''' Starts the work without waiting, for work that opens a modal dialog.
+    ''' </summary>
+    Public Function Begin(Of T)(fWork As Func(Of T)) As IAsyncResult
+        Return m_cControl.BeginInvoke(fWork)
+    End Function
+
+    Public Function [End](Of T)(arResult As IAsyncResult) As T
+        Return DirectCast(m_cControl.EndInvoke(arResult), T)
+    End Function
+
     Public Sub Run(aWork As Action)
         m_cControl.Invoke(aWork)
     End Sub
