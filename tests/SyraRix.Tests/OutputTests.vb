@@ -24,10 +24,11 @@ Public Class OutputTests
 
     <Fact>
     Public Sub KeyboardOutputTypesTheTagWithPrefixAndSuffixIntoTheFocusedWindowAndNothingWhenOff()
-        modMain.Settings = New clsSettings() With {.TagPrefix = "[", .TagSuffix = "{CR}", .InterCharacterDelay = 0, .InterScanDelay = 0}
+        modMain.Settings = New clsSettings() With {.TagPrefix = "[", .TagSuffix = "{CR}"}
 
         Using uiThread As New UiThread(), sekKeyboard As New ScanEmitterKeyboard()
             Dim txtTarget As TextBox = ShowTarget(uiThread)
+            Assert.True(DeviceProcess.WaitUntil(Function() uiThread.Invoke(Function() txtTarget.Focused), 5000))
             Thread.Sleep(1000)
 
             ApplicationMessenger.DispatchSharedTagScanned(TAG_ID, 0)
