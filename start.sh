@@ -1,0 +1,19 @@
+#!/usr/bin/env bash
+# Builds and starts the program under Mono. Where there is no desktop (no DISPLAY), it runs on a
+# display of its own (Xvfb, :20) with a system tray (trayer) for its tray icon and menu.
+set -euo pipefail
+cd "$(dirname "$0")"
+
+dotnet build 001_SyraRix/src/SyraRix.vbproj -nologo -v q
+
+if [ -z "${DISPLAY:-}" ]; then
+    Xvfb :20 -screen 0 1280x1024x24 -nolisten tcp >/dev/null 2>&1 &
+    trap 'kill $! 2>/dev/null || true' EXIT
+    export DISPLAY=:20
+    sleep 1
+    trayer --edge top --align left --widthtype pixel --width 100 --heighttype pixel --height 24 >/dev/null 2>&1 &
+fi
+
+# Paths in the settings use backslashes; a serial line may be a pty pair (stubs/modemlines).
+export MONO_IOMAP=all LD_PRELOAD=$PWD/stubs/modemlines/libmodemlines.so
+mono 001_SyraRix/src/bin/Debug/net48/SyraRix.exe
