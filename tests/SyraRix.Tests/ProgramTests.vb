@@ -21,22 +21,53 @@ Public Class ProgramTests
         End Sub
     End Class
 
-    <Fact>
-    Public Sub StartsUnderXvfbAndRunsUntilExitIsChosenInTheTrayMenu()
-        Using dpProgram As New DeviceProcess("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SyraRix.exe"), Nothing)
-            Thread.Sleep(6000)
-            Assert.False(dpProgram.HasExited, String.Join("; ", dpProgram.Output))
+    ''' <summary>
+    ''' The program, started as its users start it, reads a tag from the Zebra stand-in, writes it
+    ''' to its output file, beeps only when EnableBeep is on (ALSA's default device is pointed at a
+    ''' file for the run), and keeps running until Exit is chosen in its tray menu.
+    ''' </summary>
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub StartsUnderXvfbAndRunsUntilExitIsChosenInTheTrayMenu(blnBeep As Boolean)
+        Dim strHome As String = Path.Combine(Path.GetTempPath(), "syrarix-home-" & Guid.NewGuid().ToString("N"))
+        Dim strSound As String = Path.Combine(strHome, "played.raw")
+        Dim strTags As String = Path.Combine(strHome, "tags.txt")
+        Directory.CreateDirectory(strHome)
+        File.WriteAllText(Path.Combine(strHome, ".asoundrc"), "pcm.!default { type file; slave.pcm ""null""; file """ & strSound & """; format ""raw"" }" & vbLf)
 
-            ' The tray icon is the first in the system tray at the top left; Exit is the menu's
-            ' last item.
-            Assert.True(DeviceProcess.WaitUntil(
-                Function()
-                    XDo.Run("mousemove 14 10 click 3")
-                    Thread.Sleep(1500)
-                    XDo.Run("mousemove 70 102 click 1")
-                    Return DeviceProcess.WaitUntil(Function() dpProgram.HasExited, 4000)
-                End Function, 60000), "the program did not exit from its tray menu")
-        End Using
+        Dim csSettings As New clsSettings() With {.ReaderType = ReaderTypeEnum.ZebraFX7500, .ReaderHost = "127.0.0.1", .EnableBeep = blnBeep,
+            .EnableKeyboardOutput = False, .EnableAdvantexOutput = False, .FileOutputEnable = True, .FileOutputFileName = strTags}
+        csSettings.AntennaEnabled(0) = True
+        csSettings.SaveSettings()
+        Dim strOldHome As String = Environment.GetEnvironmentVariable("HOME")
+        Environment.SetEnvironmentVariable("HOME", strHome)
+
+        Try
+            Using dpDevice = DeviceProcess.Device("zebra --tag E28011700000000000000099:0"),
+                  dpProgram As New DeviceProcess("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SyraRix.exe"), Nothing)
+                Assert.True(DeviceProcess.WaitUntil(Function() File.Exists(strTags) AndAlso File.ReadAllText(strTags).Contains("00000000000000000153"), 20000), String.Join("; ", dpProgram.Output))
+                Thread.Sleep(2000)
+                Assert.False(dpProgram.HasExited, String.Join("; ", dpProgram.Output))
+
+                ' The tray icon is the first in the system tray at the top left; Exit is the
+                ' menu's last item.
+                Assert.True(DeviceProcess.WaitUntil(
+                    Function()
+                        XDo.Run("mousemove 14 10 click 3")
+                        Thread.Sleep(1500)
+                        XDo.Run("mousemove 70 102 click 1")
+                        Return DeviceProcess.WaitUntil(Function() dpProgram.HasExited, 4000)
+                    End Function, 60000), "the program did not exit from its tray menu")
+            End Using
+
+            ' ALSA writes the file out when the program closes its sound device on the way out.
+            Assert.Equal(blnBeep, File.Exists(strSound) AndAlso New FileInfo(strSound).Length > 0)
+        Finally
+            Environment.SetEnvironmentVariable("HOME", strOldHome)
+            Directory.Delete(strHome, True)
+            Call New clsSettings().SaveSettings()
+        End Try
     End Sub
 
     <Fact>
