@@ -27,13 +27,14 @@ Module WsDiscovery
                     Try
                         Dim iepSender As New IPEndPoint(IPAddress.Any, 0)
                         Dim xdProbe As New XmlDocument()
-                        xdProbe.LoadXml(Encoding.UTF8.GetString(ucClient.Receive(iepSender)))
+                        xdProbe.Load(New MemoryStream(ucClient.Receive(iepSender)))
 
                         Dim xnmNames As New XmlNamespaceManager(xdProbe.NameTable)
                         xnmNames.AddNamespace("s", NS_SOAP)
                         xnmNames.AddNamespace("a", NS_WSA)
                         xnmNames.AddNamespace("d", NS_WSD)
-                        If xdProbe.SelectSingleNode("/s:Envelope/s:Body/d:Probe", xnmNames) Is Nothing Then Continue Do
+                        Dim xnTypes As XmlNode = xdProbe.SelectSingleNode("/s:Envelope/s:Body/d:Probe/d:Types", xnmNames)
+                        If xnTypes Is Nothing OrElse Not xnTypes.InnerText.Contains("ISO24791-3") Then Continue Do
 
                         Dim strMessageID As String = xdProbe.SelectSingleNode("/s:Envelope/s:Header/a:MessageID", xnmNames).InnerText
                         Dim strAddress As String = If(GetOption("--address"), "127.0.0.1")
