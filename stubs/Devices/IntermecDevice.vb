@@ -15,23 +15,7 @@ Module IntermecDevice
         Dim mreReading As New ManualResetEvent(False)
         Dim aintAntennas() As Integer = {1}
 
-        Dim tReport As New Thread(
-            Sub()
-                Try
-                    Do
-                        mreReading.WaitOne()
-                        For Each kvpTag In Tags.Snapshot().Where(Function(t) aintAntennas.Contains(t.Value + 1))
-                            SyncLock swWriter
-                                swWriter.WriteLine("EVT:TAG " & kvpTag.Key)
-                            End SyncLock
-                        Next
-                        Thread.Sleep(100)
-                    Loop
-                Catch
-                    ' The client went away.
-                End Try
-            End Sub) With {.IsBackground = True}
-        tReport.Start()
+        Dim tReport As Thread = StartReporting(swWriter, mreReading, Function() Tags.Snapshot().Where(Function(t) aintAntennas.Contains(t.Value + 1)).Select(Function(t) "EVT:TAG " & t.Key))
 
         Do
             Dim strLine As String = srReader.ReadLine()

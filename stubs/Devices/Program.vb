@@ -88,6 +88,31 @@ Module Program
         tAccept.Start()
     End Sub
 
+    ''' <summary>
+    ''' Writes the lines given for the tags in range every 100 ms while reporting is set, until
+    ''' the client goes away.
+    ''' </summary>
+    Public Function StartReporting(swWriter As StreamWriter, mreReporting As ManualResetEvent, fLines As Func(Of IEnumerable(Of String))) As Thread
+        Dim tReport As New Thread(
+            Sub()
+                Try
+                    Do
+                        mreReporting.WaitOne()
+                        For Each strLine As String In fLines()
+                            SyncLock swWriter
+                                swWriter.WriteLine(strLine)
+                            End SyncLock
+                        Next
+                        Thread.Sleep(100)
+                    Loop
+                Catch
+                    ' The client went away.
+                End Try
+            End Sub) With {.IsBackground = True}
+        tReport.Start()
+        Return tReport
+    End Function
+
 End Module
 
 ''' <summary>

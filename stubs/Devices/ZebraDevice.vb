@@ -19,23 +19,7 @@ Module ZebraDevice
 
         swWriter.WriteLine("FX7500 Stand-in Reader")
 
-        Dim tReport As New Thread(
-            Sub()
-                Try
-                    Do
-                        mreReporting.WaitOne()
-                        For Each kvpTag In Tags.Snapshot()
-                            SyncLock swWriter
-                                swWriter.WriteLine("TAG {0} {1}", kvpTag.Key, kvpTag.Value)
-                            End SyncLock
-                        Next
-                        Thread.Sleep(100)
-                    Loop
-                Catch
-                    ' The client went away.
-                End Try
-            End Sub) With {.IsBackground = True}
-        tReport.Start()
+        Dim tReport As Thread = StartReporting(swWriter, mreReporting, Function() Tags.Snapshot().Select(Function(t) String.Format("TAG {0} {1}", t.Key, t.Value)))
 
         Do
             Dim strLine As String = srReader.ReadLine()
