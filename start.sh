@@ -8,7 +8,8 @@ dotnet build 001_SyraRix/src/SyraRix.vbproj -nologo -v q
 
 if [ -z "${DISPLAY:-}" ]; then
     Xvfb :20 -screen 0 1280x1024x24 -nolisten tcp >/dev/null 2>&1 &
-    trap 'kill $! 2>/dev/null || true' EXIT
+    xvfb=$!
+    trap 'kill $xvfb 2>/dev/null || true' EXIT
     export DISPLAY=:20
     sleep 1
     trayer --edge top --align left --widthtype pixel --width 100 --heighttype pixel --height 24 >/dev/null 2>&1 &
