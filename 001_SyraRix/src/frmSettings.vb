@@ -98,7 +98,8 @@ Public Class frmSettings
         Settings.ReaderUsername = Me.txtReaderUsername.Text
         Settings.ReaderPassword = Me.txtReaderPassword.Text
         Settings.ScanDevices.Clear()
-        Settings.ScanDevices.AddRange(Me.m_lstScanDevices)
+        ' A copy again, so that later edits in this window stay out of the saved list until saved.
+        Settings.ScanDevices.AddRange(DevicesFromXml(DevicesToXml(Me.m_lstScanDevices)))
 
         Settings.AntennaPower = CInt(Me.nudAntennaPower.Value)
         Settings.AntennaEnabled(0) = Me.chkAntenna0.Checked
