@@ -1,3 +1,4 @@
+' Stand-in for the Alien reader, a device (see Program.vb and the README).
 ''' <summary>
 ''' The Alien reader: a text command line over TCP that checks the user name and password it was
 ''' started with, and heartbeat datagrams to 127.0.0.1:3988 with --announce.

@@ -1,3 +1,4 @@
+' Stand-in for the Intermec IF2 reader, a device (see Program.vb and the README).
 ''' <summary>
 ''' The Intermec reader: BRI-like lines over TCP. "ATTRIB ANTS=1,2" picks the antennas (counted
 ''' from 1), "READ" reports the tags in range on them as "EVT:TAG HEX" every 100 ms until

@@ -1,3 +1,4 @@
+' Stand-in for the cordless scanner, a device (see Program.vb and the README).
 Imports System.IO.Ports
 
 ''' <summary>

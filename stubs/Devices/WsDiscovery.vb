@@ -1,3 +1,4 @@
+' Stand-in for the Zebra reader's WS-Discovery answer, a device (see Program.vb and the README).
 Imports System.Xml
 
 ''' <summary>

@@ -1,3 +1,4 @@
+' Stand-in for the Zebra FX7500 reader, a device (see Program.vb and the README).
 ''' <summary>
 ''' The Zebra reader: over TCP, "START" reports each tag in range as "TAG HEX ANTENNA" every
 ''' 100 ms until "STOP". With --wsd it answers WS-Discovery probes for the ISO 24791-3 contract.
