@@ -12,7 +12,7 @@ Public Class OutputTests
     Private Shared Function ShowTarget(uiThread As UiThread) As TextBox
         Return uiThread.Invoke(
             Function()
-                Dim fTarget As New Form() With {.Text = "Wedge target"}
+                Dim fTarget As New Form() With {.Text = "Wedge target", .StartPosition = FormStartPosition.Manual, .Location = New Drawing.Point(300, 300), .Size = New Drawing.Size(400, 200)}
                 Dim txtTarget As New TextBox() With {.Multiline = True, .AcceptsReturn = True, .Dock = DockStyle.Fill}
                 fTarget.Controls.Add(txtTarget)
                 fTarget.Show()
@@ -28,6 +28,9 @@ Public Class OutputTests
 
         Using uiThread As New UiThread(), sekKeyboard As New ScanEmitterKeyboard()
             Dim txtTarget As TextBox = ShowTarget(uiThread)
+            ' Clicked into, as a person would, since the display has no window manager to focus it.
+            Thread.Sleep(500)
+            XDo.Run("mousemove 500 400 click 1")
             Assert.True(DeviceProcess.WaitUntil(Function() uiThread.Invoke(Function() txtTarget.Focused), 5000))
             Thread.Sleep(1000)
 
