@@ -66,6 +66,8 @@ Module Program
     ''' </summary>
     Public Sub Listen(intPort As Integer, aServe As Action(Of TcpClient))
         Dim tlListener As New TcpListener(IPAddress.Loopback, intPort)
+        ' A device restarted on its fixed port must not wait for the last run's closed connections.
+        tlListener.Server.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
         tlListener.Start()
 
         Dim tAccept As New Thread(
