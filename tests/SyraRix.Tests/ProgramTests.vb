@@ -62,7 +62,8 @@ Public Class ProgramTests
             End Using
 
             ' ALSA writes the file out when the program closes its sound device on the way out.
-            Assert.Equal(blnBeep, File.Exists(strSound) AndAlso New FileInfo(strSound).Length > 0)
+            Dim lngPlayed As Long = If(File.Exists(strSound), New FileInfo(strSound).Length, 0)
+            Assert.True(blnBeep = (lngPlayed > 0), lngPlayed & " bytes played")
         Finally
             Environment.SetEnvironmentVariable("HOME", strOldHome)
             Directory.Delete(strHome, True)
