@@ -91,6 +91,16 @@ Module Program
     End Sub
 
     ''' <summary>
+    ''' Opens the serial line (at 115200 baud) and serves it on its own thread.
+    ''' </summary>
+    Public Sub ServeSerial(strPort As String, aServe As Action(Of Stream))
+        Dim spPort As New IO.Ports.SerialPort(strPort, 115200)
+        spPort.Open()
+        Dim tSerial As New Thread(Sub() aServe(spPort.BaseStream)) With {.IsBackground = True}
+        tSerial.Start()
+    End Sub
+
+    ''' <summary>
     ''' Writes the lines given for the tags in range every 100 ms while reporting is set, until
     ''' the client goes away.
     ''' </summary>

@@ -1,5 +1,4 @@
 ' Stand-in for the Rodinbell S8600 reader, a device (see Program.vb and the README).
-Imports System.IO.Ports
 
 ''' <summary>
 ''' The S8600 reader: its framed binary protocol over TCP and a serial line, and the network
@@ -25,10 +24,7 @@ Module S8600Device
 
         Dim strSerial As String = GetOption("--serial")
         If strSerial IsNot Nothing Then
-            Dim spPort As New SerialPort(strSerial, 115200)
-            spPort.Open()
-            Dim tSerial As New Thread(Sub() Serve(spPort.BaseStream)) With {.IsBackground = True}
-            tSerial.Start()
+            ServeSerial(strSerial, AddressOf Serve)
         End If
 
         If GetOption("--discovery") IsNot Nothing Then StartDiscovery(If(strTcpPort, "4001"))

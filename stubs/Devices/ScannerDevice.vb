@@ -1,5 +1,4 @@
 ' Stand-in for the cordless scanner, a device (see Program.vb and the README).
-Imports System.IO.Ports
 
 ''' <summary>
 ''' The cordless scanner: lines ending in CR over TCP (behind the Bluetooth stand-in) or a serial
@@ -18,10 +17,7 @@ Module ScannerDevice
         Dim strSerial As String = GetOption("--serial")
 
         If strSerial IsNot Nothing Then
-            Dim spPort As New SerialPort(strSerial, 115200)
-            spPort.Open()
-            Dim tSerial As New Thread(Sub() Serve(spPort.BaseStream)) With {.IsBackground = True}
-            tSerial.Start()
+            ServeSerial(strSerial, AddressOf Serve)
         Else
             Listen(CInt(GetOption("--tcp", "7001")), Sub(tc) Serve(tc.GetStream()))
         End If
