@@ -240,3 +240,31 @@ Public Module XDo
         End Using
     End Sub
 End Module
+
+''' <summary>
+''' The base of the test classes whose tests write the program's settings files: each of their
+''' tests leaves settings.xml and settings_backup.xml as it found them, putting back the files
+''' that were there and removing the ones that were not.
+''' </summary>
+Public MustInherit Class SettingsFilesKept
+    Implements IDisposable
+
+    Private ReadOnly m_dicFiles As New Dictionary(Of String, Byte())
+
+    Protected Sub New()
+        For Each strName As String In {"settings.xml", "settings_backup.xml"}
+            Dim strFile As String = Path.Combine(clsSettings.AppDataPath, strName)
+            m_dicFiles(strFile) = If(File.Exists(strFile), File.ReadAllBytes(strFile), Nothing)
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each kvpFile As KeyValuePair(Of String, Byte()) In m_dicFiles
+            If kvpFile.Value IsNot Nothing Then
+                File.WriteAllBytes(kvpFile.Key, kvpFile.Value)
+            ElseIf File.Exists(kvpFile.Key) Then
+                File.Delete(kvpFile.Key)
+            End If
+        Next
+    End Sub
+End Class

@@ -3,6 +3,7 @@
 ''' display, the Advantex TCP output and the file output.
 ''' </summary>
 Public Class OutputTests
+    Inherits SettingsFilesKept
 
     Private Shared ReadOnly TAG_ID As Byte() = HexStringToBytes("E28011700000000000000042")
 

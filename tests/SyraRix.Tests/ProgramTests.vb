@@ -2,6 +2,7 @@
 ''' The program's start, and the rules that its jobs rest on.
 ''' </summary>
 Public Class ProgramTests
+    Inherits SettingsFilesKept
 
     ''' <summary>
     ''' Calls the reader base class's tag rules directly.
@@ -67,7 +68,6 @@ Public Class ProgramTests
         Finally
             Environment.SetEnvironmentVariable("HOME", strOldHome)
             Directory.Delete(strHome, True)
-            Call New clsSettings().SaveSettings()
         End Try
     End Sub
 
@@ -129,8 +129,6 @@ Public Class ProgramTests
             Assert.Equal({"Cradle", "/dev/ttyS3", "9600", "7", "Even", "Two", "True", "False", "True", "15"},
                          {sdcsLoaded.Name, sdcsLoaded.ComPort, sdcsLoaded.BaudRate, sdcsLoaded.DataBits, sdcsLoaded.Parity, sdcsLoaded.StopBits, sdcsLoaded.RtsCts, sdcsLoaded.DsrDtr, sdcsLoaded.XOnXOff, sdcsLoaded.TXPower}.Select(Function(o) o.ToString()).ToArray())
         Next
-
-        Call New clsSettings().SaveSettings()
     End Sub
 
     Private Shared Function CorruptMainFileAndLoad(strMain As String) As clsSettings

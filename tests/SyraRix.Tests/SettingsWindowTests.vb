@@ -2,6 +2,7 @@
 ''' The settings window's save path and the settings password.
 ''' </summary>
 Public Class SettingsWindowTests
+    Inherits SettingsFilesKept
 
     <Fact>
     Public Sub SavingAChangeInEachGroupRaisesItsEventAndWritesTheFile()
@@ -59,8 +60,6 @@ Public Class SettingsWindowTests
 
             uiThread.Run(Sub() fSettings.Close())
         End Using
-
-        Call New clsSettings().SaveSettings()
     End Sub
 
     <Fact>
