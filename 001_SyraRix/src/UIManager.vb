@@ -27,6 +27,8 @@ Public Class UIManager
     Private WithEvents m_fSettings As frmSettings
     Private WithEvents m_fMonitor As frmMonitor
     Private m_tTagMonitorThread As Threading.Thread
+    Private m_acTagMonitorContext As New ApplicationContext
+    Private ReadOnly m_mreTagMonitorCreated As New Threading.ManualResetEvent(False)
     Private m_blnTagMonitorVisible As Boolean
     Private m_blnDisposed As Boolean
 
@@ -42,6 +44,9 @@ Public Class UIManager
         ' calling thread's message loop, as under Mono.
         m_tTagMonitorThread.IsBackground = True
         m_tTagMonitorThread.Start()
+        ' Waits until that thread has built its form. Under Mono, two threads that lay out text at
+        ' the same time can corrupt the font caches they share, and both then hang.
+        m_mreTagMonitorCreated.WaitOne()
 
         m_amMessenger = New ApplicationMessenger
         Log.LogDebug("UIManager", "Created")
@@ -137,13 +142,15 @@ Public Class UIManager
             ' Reading Handle forces the window handle to be created. BeginInvoke needs that handle
             ' even while the form has never been shown.
             Dim hndOurWindowHandle As IntPtr = Me.m_fMonitor.Handle
+            Me.m_mreTagMonitorCreated.Set()
             ' Runs a message loop with no main form. It returns only when ExitThread is called on
             ' this thread, and then the form is disposed here.
-            Application.Run()
+            Application.Run(Me.m_acTagMonitorContext)
 
             Me.m_fMonitor.Dispose()
             Me.m_fMonitor = Nothing
         Catch ex As Exception
+            Me.m_mreTagMonitorCreated.Set()
         End Try
     End Sub
 
@@ -160,10 +167,15 @@ Public Class UIManager
                 End If
                 If (Me.m_fMonitor IsNot Nothing) Then
                     ' Posts ExitThread to the monitor thread, which ends its Application.Run. That
-                    ' thread then disposes the form itself.
+                    ' thread then disposes the form itself. The form is made the loop's main form
+                    ' first, because Mono sends the quit message to the main form's thread, or to
+                    ' the program's first UI thread where the loop has no main form.
                     Me.m_fMonitor.BeginInvoke(Sub()
+                                                  Me.m_acTagMonitorContext.MainForm = Me.m_fMonitor
                                                   Application.ExitThread()
                                               End Sub)
+                    ' No UI thread may be left running in its message loop when Main returns.
+                    Me.m_tTagMonitorThread.Join()
                 End If
 
                 Log.LogDebug("UIManager", "Destroyed")
