@@ -2,8 +2,10 @@ Imports System.Windows.Forms
 
 Namespace Global.Valtatia.Logging
     ''' <summary>
-    ''' A list that shows log entries as they are logged, from any thread. It registers itself
-    ''' when created and keeps the newest MAX_LINES lines.
+    ''' A list that shows log entries as they are logged, from any thread, newest first. It
+    ''' registers itself when created and keeps the newest MAX_LINES lines. The newest line stays
+    ''' in view without the list being scrolled: under Mono, a scroll on a thread other than the
+    ''' program's first UI thread can wait for ever for an X event that the other thread took.
     ''' </summary>
     Public Class ScreenLogListener
         Inherits ListBox
@@ -52,12 +54,13 @@ Namespace Global.Valtatia.Logging
             If astrLines.Length = 0 Then Return
 
             Me.BeginUpdate()
-            Me.Items.AddRange(astrLines)
+            For Each strLine As String In astrLines
+                Me.Items.Insert(0, strLine)
+            Next
             Do While Me.Items.Count > MAX_LINES
-                Me.Items.RemoveAt(0)
+                Me.Items.RemoveAt(MAX_LINES)
             Loop
             Me.EndUpdate()
-            Me.TopIndex = Me.Items.Count - 1
         End Sub
 
         Protected Overrides Sub Dispose(disposing As Boolean)
