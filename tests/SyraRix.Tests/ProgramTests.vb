@@ -71,6 +71,47 @@ Public Class ProgramTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Monitor... in the tray menu shows the tag monitor, which runs on a thread of its own, with
+    ''' the tags in range and the log newest first, and hides it again; disposing the UI manager, as
+    ''' Exit does, ends that thread (read from its private field), which disposes the monitor.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTrayMenuShowsAndHidesTheTagMonitorAndDisposingTheUIManagerEndsItsThread()
+        modMain.Settings = New clsSettings()
+
+        Using uiThread As New UiThread()
+            Dim uimManager As UIManager = uiThread.Invoke(Function() New UIManager())
+            Dim fMonitor As Form = Nothing
+            Assert.True(ClickMonitorInTheTrayMenu(Function()
+                                                      fMonitor = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Text = "Tag Monitor" AndAlso f.Visible)
+                                                      Return fMonitor IsNot Nothing
+                                                  End Function), "the monitor did not open from the tray menu")
+
+            Dim lvTags As ListView = DirectCast(fMonitor.Controls.Find("lvTags", True)(0), ListView)
+            Dim lbLog As ListBox = DirectCast(fMonitor.Controls.Find("ScreenLogListener1", True)(0), ListBox)
+            ApplicationMessenger.DispatchSharedTagListUpdated({New Tag(HexStringToBytes("E28011700000000000000077"), 2)})
+            Valtatia.Logging.Log.LogInfo("ProgramTests", "the newest line")
+            Assert.True(DeviceProcess.WaitUntil(Function() CBool(fMonitor.Invoke(Function() lvTags.Items.Count = 1 AndAlso lbLog.Items(0).ToString().EndsWith("the newest line"))), 5000))
+            Assert.Equal({"E28011700000000000000077", "2"}, DirectCast(fMonitor.Invoke(Function() {lvTags.Items(0).Text, lvTags.Items(0).SubItems(1).Text}), String()))
+
+            Assert.True(ClickMonitorInTheTrayMenu(Function() Not fMonitor.Visible), "the monitor did not hide from the tray menu")
+            uiThread.Run(Sub() uimManager.Dispose())
+            Dim tMonitor As Thread = DirectCast(GetType(UIManager).GetField("m_tTagMonitorThread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(uimManager), Thread)
+            Assert.True(fMonitor.IsDisposed AndAlso Not tMonitor.IsAlive, "the monitor is not disposed, or its thread still runs")
+        End Using
+    End Sub
+
+    Private Shared Function ClickMonitorInTheTrayMenu(fDone As Func(Of Boolean)) As Boolean
+        Return DeviceProcess.WaitUntil(
+            Function()
+                XDo.Run("mousemove 14 10 click 3")
+                Thread.Sleep(1500)
+                XDo.Run("mousemove 70 51 click 1")
+                Return DeviceProcess.WaitUntil(fDone, 3000)
+            End Function, 30000)
+    End Function
+
     <Fact>
     Public Sub ATagSeenTwiceIsScannedOnceDecaysAndDropsOutAfterItsLifetime()
         modMain.Settings = New clsSettings()
