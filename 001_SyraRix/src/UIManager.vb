@@ -27,7 +27,7 @@ Public Class UIManager
     Private WithEvents m_fSettings As frmSettings
     Private WithEvents m_fMonitor As frmMonitor
     Private m_tTagMonitorThread As Threading.Thread
-    Private m_acTagMonitorContext As New ApplicationContext
+    Private ReadOnly m_acTagMonitorContext As New ApplicationContext
     Private ReadOnly m_mreTagMonitorCreated As New Threading.ManualResetEvent(False)
     Private m_blnTagMonitorVisible As Boolean
     Private m_blnDisposed As Boolean
