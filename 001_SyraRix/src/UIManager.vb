@@ -26,27 +26,17 @@ Public Class UIManager
     Private WithEvents m_tiTrayIcon As TrayIcon
     Private WithEvents m_fSettings As frmSettings
     Private WithEvents m_fMonitor As frmMonitor
-    Private m_tTagMonitorThread As Threading.Thread
-    Private ReadOnly m_acTagMonitorContext As New ApplicationContext
-    Private ReadOnly m_mreTagMonitorCreated As New Threading.ManualResetEvent(False)
     Private m_blnTagMonitorVisible As Boolean
     Private m_blnDisposed As Boolean
 
     Public Sub New()
         m_tiTrayIcon = New TrayIcon
 
-        ' The monitor form gets its own STA thread and message loop, because Windows Forms needs
-        ' STA. This lets the form be shown or hidden without a form on the calling thread.
-        m_tTagMonitorThread = New Threading.Thread(AddressOf Me.TagMonitorThread)
-        m_tTagMonitorThread.Name = "Tag Monitor Thread"
-        m_tTagMonitorThread.SetApartmentState(Threading.ApartmentState.STA)
-        ' Background, so that the process can end even where Application.Exit stops only the
-        ' calling thread's message loop, as under Mono.
-        m_tTagMonitorThread.IsBackground = True
-        m_tTagMonitorThread.Start()
-        ' Waits until that thread has built its form. Under Mono, two threads that lay out text at
-        ' the same time can corrupt the font caches they share, and both then hang.
-        m_mreTagMonitorCreated.WaitOne()
+        ' The monitor form lives on the calling thread, the program's UI thread, hidden until the
+        ' tray menu shows it. Reading Handle forces the window handle to be created. BeginInvoke
+        ' needs that handle even while the form has never been shown.
+        m_fMonitor = New frmMonitor
+        Dim hndOurWindowHandle As IntPtr = m_fMonitor.Handle
 
         m_amMessenger = New ApplicationMessenger
         Log.LogDebug("UIManager", "Created")
@@ -122,8 +112,8 @@ Public Class UIManager
             m_blnTagMonitorVisible = blnVisible
 
             Try
-                ' The form belongs to the monitor thread, so Show and Hide are marshalled there.
-                ' If the thread has not created the form yet, the call is skipped.
+                ' Show and Hide are marshalled to the form's thread. If there is no form, the call
+                ' is skipped.
                 m_fMonitor?.BeginInvoke(Sub()
                                             If (blnVisible AndAlso (Me.m_fMonitor.Visible.Equals(False))) Then
                                                 Me.m_fMonitor.Show()
@@ -134,24 +124,6 @@ Public Class UIManager
             Catch
             End Try
         End If
-    End Sub
-
-    Private Sub TagMonitorThread()
-        Try
-            Me.m_fMonitor = New frmMonitor
-            ' Reading Handle forces the window handle to be created. BeginInvoke needs that handle
-            ' even while the form has never been shown.
-            Dim hndOurWindowHandle As IntPtr = Me.m_fMonitor.Handle
-            Me.m_mreTagMonitorCreated.Set()
-            ' Runs a message loop with no main form. It returns only when ExitThread is called on
-            ' this thread, and then the form is disposed here.
-            Application.Run(Me.m_acTagMonitorContext)
-
-            Me.m_fMonitor.Dispose()
-            Me.m_fMonitor = Nothing
-        Catch ex As Exception
-            Me.m_mreTagMonitorCreated.Set()
-        End Try
     End Sub
 
     Protected Overridable Sub Dispose(disposing As Boolean)
@@ -166,16 +138,8 @@ Public Class UIManager
                     Me.m_tiTrayIcon = Nothing
                 End If
                 If (Me.m_fMonitor IsNot Nothing) Then
-                    ' Posts ExitThread to the monitor thread, which ends its Application.Run. That
-                    ' thread then disposes the form itself. The form is made the loop's main form
-                    ' first, because Mono sends the quit message to the main form's thread, or to
-                    ' the program's first UI thread where the loop has no main form.
-                    Me.m_fMonitor.BeginInvoke(Sub()
-                                                  Me.m_acTagMonitorContext.MainForm = Me.m_fMonitor
-                                                  Application.ExitThread()
-                                              End Sub)
-                    ' No UI thread may be left running in its message loop when Main returns.
-                    Me.m_tTagMonitorThread.Join()
+                    Me.m_fMonitor.Dispose()
+                    Me.m_fMonitor = Nothing
                 End If
 
                 Log.LogDebug("UIManager", "Destroyed")

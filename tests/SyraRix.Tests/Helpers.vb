@@ -189,44 +189,56 @@ End Class
 Public Class UiThread
     Implements IDisposable
 
-    Private m_cControl As Control
+    Private m_fForm As Form
+    Private ReadOnly m_acContext As New ApplicationContext()
+    Private ReadOnly m_tThread As Thread
 
     Public Sub New()
         Dim mreReady As New ManualResetEvent(False)
-        Dim tThread As New Thread(
+        m_tThread = New Thread(
             Sub()
-                m_cControl = New Control()
-                m_cControl.CreateControl()
-                Dim hwndForce As IntPtr = m_cControl.Handle
+                m_fForm = New Form()
+                Dim hwndForce As IntPtr = m_fForm.Handle
                 mreReady.Set()
-                Application.Run()
+                Application.Run(m_acContext)
             End Sub) With {.IsBackground = True}
-        tThread.SetApartmentState(ApartmentState.STA)
-        tThread.Start()
+        m_tThread.SetApartmentState(ApartmentState.STA)
+        m_tThread.Start()
         mreReady.WaitOne()
     End Sub
 
     Public Function Invoke(Of T)(fWork As Func(Of T)) As T
-        Return DirectCast(m_cControl.Invoke(fWork), T)
+        Return DirectCast(m_fForm.Invoke(fWork), T)
     End Function
 
     ''' <summary>
     ''' Starts the work without waiting, for work that opens a modal dialog.
     ''' </summary>
     Public Function Begin(Of T)(fWork As Func(Of T)) As IAsyncResult
-        Return m_cControl.BeginInvoke(fWork)
+        Return m_fForm.BeginInvoke(fWork)
     End Function
 
     Public Function [End](Of T)(arResult As IAsyncResult) As T
-        Return DirectCast(m_cControl.EndInvoke(arResult), T)
+        Return DirectCast(m_fForm.EndInvoke(arResult), T)
     End Function
 
     Public Sub Run(aWork As Action)
-        m_cControl.Invoke(aWork)
+        m_fForm.Invoke(aWork)
     End Sub
 
+    ''' <summary>
+    ''' Ends the loop and waits for the thread: under Mono, a UI thread left in its loop reads the
+    ''' X events that another one may wait for. Mono sends ExitThread's quit message to the thread
+    ''' of the loop's main form (without one, to the first UI thread), so the hidden form becomes
+    ''' the main form first.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        m_cControl.BeginInvoke(New MethodInvoker(Sub() Application.ExitThread()))
+        m_fForm.BeginInvoke(New MethodInvoker(
+            Sub()
+                m_acContext.MainForm = m_fForm
+                Application.ExitThread()
+            End Sub))
+        m_tThread.Join(10000)
     End Sub
 End Class
 

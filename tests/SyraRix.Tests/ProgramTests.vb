@@ -72,12 +72,13 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' Monitor... in the tray menu shows the tag monitor, which runs on a thread of its own, with
-    ''' the tags in range and the log newest first, and hides it again; disposing the UI manager, as
-    ''' Exit does, ends that thread (read from its private field), which disposes the monitor.
+    ''' Monitor... in the tray menu shows the tag monitor, which lives on the UI manager's thread,
+    ''' with the tags in range and the log newest first; its log list scrolls (under Mono, a scroll
+    ''' that another UI thread could answer waits for ever), and the menu hides the monitor again;
+    ''' disposing the UI manager, as Exit does, disposes the monitor.
     ''' </summary>
     <Fact>
-    Public Sub TheTrayMenuShowsAndHidesTheTagMonitorAndDisposingTheUIManagerEndsItsThread()
+    Public Sub TheTrayMenuShowsTheTagMonitorWhoseLogScrollsAndHidesItAgain()
         modMain.Settings = New clsSettings()
 
         Using uiThread As New UiThread()
@@ -91,14 +92,22 @@ Public Class ProgramTests
             Dim lvTags As ListView = DirectCast(fMonitor.Controls.Find("lvTags", True)(0), ListView)
             Dim lbLog As ListBox = DirectCast(fMonitor.Controls.Find("ScreenLogListener1", True)(0), ListBox)
             ApplicationMessenger.DispatchSharedTagListUpdated({New Tag(HexStringToBytes("E28011700000000000000077"), 2)})
+            For intLine As Integer = 1 To 100
+                Valtatia.Logging.Log.LogInfo("ProgramTests", "line " & intLine)
+            Next
             Valtatia.Logging.Log.LogInfo("ProgramTests", "the newest line")
             Assert.True(DeviceProcess.WaitUntil(Function() CBool(fMonitor.Invoke(Function() lvTags.Items.Count = 1 AndAlso lbLog.Items(0).ToString().EndsWith("the newest line"))), 5000))
             Assert.Equal({"E28011700000000000000077", "2"}, DirectCast(fMonitor.Invoke(Function() {lvTags.Items(0).Text, lvTags.Items(0).SubItems(1).Text}), String()))
 
+            For Each intTop As Integer In {20, 40, 60, 10}
+                Dim arScrolled As IAsyncResult = fMonitor.BeginInvoke(Sub() lbLog.TopIndex = intTop)
+                Assert.True(arScrolled.AsyncWaitHandle.WaitOne(5000), "the log list hung in its scroll")
+            Next
+            Assert.NotEqual(0, CInt(fMonitor.Invoke(Function() lbLog.TopIndex)))
+
             Assert.True(ClickMonitorInTheTrayMenu(Function() Not fMonitor.Visible), "the monitor did not hide from the tray menu")
             uiThread.Run(Sub() uimManager.Dispose())
-            Dim tMonitor As Thread = DirectCast(GetType(UIManager).GetField("m_tTagMonitorThread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(uimManager), Thread)
-            Assert.True(fMonitor.IsDisposed AndAlso Not tMonitor.IsAlive, "the monitor is not disposed, or its thread still runs")
+            Assert.True(fMonitor.IsDisposed, "the monitor is not disposed")
         End Using
     End Sub
 

@@ -4,8 +4,7 @@ Namespace Global.Valtatia.Logging
     ''' <summary>
     ''' A list that shows log entries as they are logged, from any thread, newest first. It
     ''' registers itself when created and keeps the newest MAX_LINES lines. The newest line stays
-    ''' in view without the list being scrolled: under Mono, a scroll on a thread other than the
-    ''' program's first UI thread can wait for ever for an X event that the other thread took.
+    ''' in view at the top, like the newest tag in the monitor's tag list.
     ''' </summary>
     Public Class ScreenLogListener
         Inherits ListBox
