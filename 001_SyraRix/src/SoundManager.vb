@@ -1,7 +1,8 @@
 Imports Valtatia.Logging
 
 ''' <summary>
-''' Plays the scan sound on every TagScanned event, repeats of the same tag included.
+''' Plays the scan sound on a TagScanned event, repeats of the same tag included, unless the
+''' sound still plays from an earlier one: a burst of tags sounds once.
 ''' </summary>
 Public Class SoundManager
     Implements IDisposable
@@ -9,6 +10,8 @@ Public Class SoundManager
     Private WithEvents m_amMessenger As ApplicationMessenger
 
     Private m_spScan As Media.SoundPlayer
+    ' 1 while the scan sound plays.
+    Private m_intPlaying As Integer
 
     Private m_blnDisposed As Boolean
 
@@ -21,11 +24,14 @@ Public Class SoundManager
     End Sub
 
     Private Sub m_amMessenger_TagScanned(ByVal sender As Object, ByVal e As TagScannedEventArgs) Handles m_amMessenger.TagScanned
-        ' EnableBeep is read on each event, so toggling it takes effect without a restart. Play
-        ' returns without waiting for the sound to finish.
-        If Settings.EnableBeep AndAlso m_spScan IsNot Nothing Then
+        ' EnableBeep is read on each event, so toggling it takes effect without a restart. The
+        ' sound plays on a thread-pool thread, without this event waiting for it to finish, and
+        ' only one plays at a time: a player's plays share its one sound device (under Mono, two
+        ' that overlap drive it from two threads at once).
+        If Settings.EnableBeep AndAlso m_spScan IsNot Nothing AndAlso Threading.Interlocked.Exchange(m_intPlaying, 1) = 0 Then
             Log.LogDebug("SoundManager", "Emitting scan beep")
-            m_spScan.Play()
+            Dim aPlay As Action = AddressOf m_spScan.PlaySync
+            aPlay.BeginInvoke(Sub(arPlayed) m_intPlaying = 0, Nothing)
         End If
     End Sub
 

@@ -23,18 +23,22 @@ Public Class ProgramTests
     End Class
 
     ''' <summary>
-    ''' The program, started as its users start it, reads a tag from the Zebra stand-in, writes it
-    ''' to its output file, beeps only when EnableBeep is on (ALSA's default device is pointed at a
-    ''' file for the run), and keeps running until Exit is chosen in its tray menu.
+    ''' The program, started as its users start it, reads a burst of 31 tags from the Zebra stand-in
+    ''' and a tag that comes later, writes them to its output file, beeps only when EnableBeep is on,
+    ''' and keeps running until Exit is chosen in its tray menu. ALSA's default device is pointed at
+    ''' a pipe, whose open waits until the test reads it: the burst's first sound waits there, and
+    ''' the rest of the burst gets no sound of its own; once read, the later tag gets its sound.
+    ''' The program's debug log (on its output) tells each sound asked for.
     ''' </summary>
     <Theory>
     <InlineData(True)>
     <InlineData(False)>
     Public Sub StartsUnderXvfbAndRunsUntilExitIsChosenInTheTrayMenu(blnBeep As Boolean)
         Dim strHome As String = Path.Combine(Path.GetTempPath(), "syrarix-home-" & Guid.NewGuid().ToString("N"))
-        Dim strSound As String = Path.Combine(strHome, "played.raw")
+        Dim strSound As String = Path.Combine(strHome, "played.pipe")
         Dim strTags As String = Path.Combine(strHome, "tags.txt")
         Directory.CreateDirectory(strHome)
+        Process.Start("mkfifo", strSound).WaitForExit()
         File.WriteAllText(Path.Combine(strHome, ".asoundrc"), "pcm.!default { type file; slave.pcm ""null""; file """ & strSound & """; format ""raw"" }" & vbLf)
 
         Dim csSettings As New clsSettings() With {.ReaderType = ReaderTypeEnum.ZebraFX7500, .ReaderHost = "127.0.0.1", .EnableBeep = blnBeep,
@@ -43,13 +47,31 @@ Public Class ProgramTests
         csSettings.SaveSettings()
         Dim strOldHome As String = Environment.GetEnvironmentVariable("HOME")
         Environment.SetEnvironmentVariable("HOME", strHome)
+        Environment.SetEnvironmentVariable("MONO_TRACE_LISTENER", "Console.Out")
+        Dim tPlayed As Task(Of Long) = Nothing
 
         Try
-            Using dpDevice = DeviceProcess.Device("zebra --tag E28011700000000000000099:0"),
+            Using dpDevice = DeviceProcess.Device("zebra" & String.Concat(Enumerable.Range(1, 31).Select(Function(i) " --tag E280117000000000000000" & i.ToString("X2") & ":0"))),
                   dpProgram As New DeviceProcess("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SyraRix.exe"), Nothing)
-                Assert.True(DeviceProcess.WaitUntil(Function() File.Exists(strTags) AndAlso File.ReadAllText(strTags).Contains("00000000000000000153"), 20000), String.Join("; ", dpProgram.Output))
+                Dim fSounds As Func(Of Integer) = Function() dpProgram.Output.Count(Function(l) l.Contains("Emitting scan beep"))
+                Assert.True(DeviceProcess.WaitUntil(Function() File.Exists(strTags) AndAlso Enumerable.Range(1, 31).All(Function(i) File.ReadAllText(strTags).Contains(i.ToString("D20"))), 20000), String.Join("; ", dpProgram.Output.Where(Function(l) Not l.Contains(" Debug "))))
                 Thread.Sleep(2000)
-                Assert.False(dpProgram.HasExited, String.Join("; ", dpProgram.Output))
+                Assert.Equal(If(blnBeep, 1, 0), fSounds())
+
+                If blnBeep Then
+                    tPlayed = Task.Run(Function()
+                                           Using fsPipe As New FileStream(strSound, FileMode.Open, FileAccess.Read), msPlayed As New MemoryStream()
+                                               fsPipe.CopyTo(msPlayed)
+                                               Return msPlayed.Length
+                                           End Using
+                                       End Function)
+                    Thread.Sleep(1000)
+                End If
+                dpDevice.SendLine("add E28011700000000000000099 0")
+                Assert.True(DeviceProcess.WaitUntil(Function() File.ReadAllText(strTags).Contains("00000000000000000153")))
+                Thread.Sleep(1000)
+                Assert.Equal(If(blnBeep, 2, 0), fSounds())
+                Assert.False(dpProgram.HasExited, "the program ended")
 
                 ' The tray icon is the first in the system tray at the top left; Exit is the
                 ' menu's last item.
@@ -62,11 +84,11 @@ Public Class ProgramTests
                     End Function, 60000), "the program did not exit from its tray menu")
             End Using
 
-            ' ALSA writes the file out when the program closes its sound device on the way out.
-            Dim lngPlayed As Long = If(File.Exists(strSound), New FileInfo(strSound).Length, 0)
-            Assert.True(blnBeep = (lngPlayed > 0), lngPlayed & " bytes played")
+            ' The pipe ends when the program, on its way out, lets go of its sound device.
+            If blnBeep Then Assert.True(tPlayed.Wait(10000) AndAlso tPlayed.Result > 0, "no sound played")
         Finally
             Environment.SetEnvironmentVariable("HOME", strOldHome)
+            Environment.SetEnvironmentVariable("MONO_TRACE_LISTENER", Nothing)
             Directory.Delete(strHome, True)
         End Try
     End Sub
