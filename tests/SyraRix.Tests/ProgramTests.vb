@@ -54,7 +54,11 @@ Public Class ProgramTests
             Using dpDevice = DeviceProcess.Device("zebra" & String.Concat(Enumerable.Range(1, 31).Select(Function(i) " --tag E280117000000000000000" & i.ToString("X2") & ":0"))),
                   dpProgram As New DeviceProcess("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SyraRix.exe"), Nothing)
                 Dim fSounds As Func(Of Integer) = Function() dpProgram.Output.Count(Function(l) l.Contains("Emitting scan beep"))
-                Assert.True(DeviceProcess.WaitUntil(Function() File.Exists(strTags) AndAlso Enumerable.Range(1, 31).All(Function(i) File.ReadAllText(strTags).Contains(i.ToString("D20"))), 20000), String.Join("; ", dpProgram.Output.Where(Function(l) Not l.Contains(" Debug "))))
+                Assert.True(DeviceProcess.WaitUntil(
+                    Function()
+                        Dim strWritten As String = If(File.Exists(strTags), File.ReadAllText(strTags), "")
+                        Return Enumerable.Range(1, 31).All(Function(i) strWritten.Contains(i.ToString("D20")))
+                    End Function, 20000), String.Join("; ", dpProgram.Output.Where(Function(l) Not l.Contains(" Debug "))))
                 Thread.Sleep(2000)
                 Assert.Equal(If(blnBeep, 1, 0), fSounds())
 
