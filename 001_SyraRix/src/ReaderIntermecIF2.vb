@@ -11,6 +11,8 @@ Public Class ReaderIntermecIF2
     ''' </summary>
     Private WithEvents m_brReader As BRIReader
 
+    Private Const RETRY_INTERVAL As Integer = 1000
+
     ''' <summary>
     ''' False when no antenna is enabled or reading failed to start; tag events are ignored
     ''' while it is False.
@@ -63,7 +65,7 @@ Public Class ReaderIntermecIF2
 
     ''' <summary>
     ''' Each pass of the outer loop is one connection. Any exception is swallowed, the reader is
-    ''' disposed, and the loop connects again unless exit was requested.
+    ''' disposed, and the loop connects again after RETRY_INTERVAL unless exit was requested.
     ''' </summary>
     Private Sub ScannerThread()
         Try
@@ -117,7 +119,8 @@ Public Class ReaderIntermecIF2
                     Loop
 
                 Catch ex As Exception
-
+                    ' A pause before the next try, which an exit request ends.
+                    If Me.m_mreThreadExit.WaitOne(RETRY_INTERVAL) Then blnExit = True
 
                 Finally
                     Try

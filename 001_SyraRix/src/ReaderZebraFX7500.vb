@@ -12,6 +12,7 @@ Partial Public Class ReaderZebraFX7500
     Private m_mreThreadExited As ManualResetEvent
     Private m_strReaderHost As String
     Private m_lstTagList As List(Of Tag)
+    Private Const RETRY_INTERVAL As Integer = 1000
 
     ''' <summary>
     ''' Events are created once and live until Destroy. The scanner thread waits on them across
@@ -58,7 +59,7 @@ Partial Public Class ReaderZebraFX7500
     ''' <summary>
     ''' Each pass of the outer loop builds a new RFIDReader, connects and runs inventory until a
     ''' reconnect or exit is signalled. It then disconnects and, unless exit was requested, starts
-    ''' again.
+    ''' again; after an error, RETRY_INTERVAL later.
     ''' </summary>
     Private Sub ScannerThread()
         Dim intEvent As Integer
@@ -68,7 +69,7 @@ Partial Public Class ReaderZebraFX7500
             Status = ReaderStatusEnum.Idle
             Do
                 Try
-                    ' Errors in connect or inventory are swallowed. They only end this pass, so
+                    ' Errors in connect or inventory are logged. They only end this pass, so
                     ' the outer loop retries.
                     Try
                         Status = ReaderStatusEnum.Connecting
@@ -98,19 +99,22 @@ Partial Public Class ReaderZebraFX7500
                             End If
                         Loop
                     Catch ex As Exception
+                        Log.LogError("FX7500 Reader Thread: Error in reader thread, resetting...", ex)
+                        If m_mreThreadExit.WaitOne(RETRY_INTERVAL) Then blnExitThread = True
                     End Try
                 Finally
                     Log.LogInfo("FX7500 Reader Thread: Exited read loop - Cleaning up")
-                    ' Cleanup runs only on a reader that is still connected.
-                    If (Me.m_rrReader IsNot Nothing) AndAlso (Me.m_rrReader.IsConnected) Then
+                    ' Cleanup runs on every reader made, also one whose connection has dropped,
+                    ' so none is left connected with its handler; each step's errors are ignored.
+                    If (Me.m_rrReader IsNot Nothing) Then
                         Try
                             Me.m_rrReader.Actions.Inventory.Stop()
                             Me.m_rrReader.Events.AttachTagDataWithReadEvent = False
                         Catch ex As Exception
 
                         End Try
-                        RemoveHandler m_rrReader.Events.ReadNotify, AddressOf OnRead
                         Try
+                            RemoveHandler m_rrReader.Events.ReadNotify, AddressOf OnRead
                             Me.m_rrReader.Disconnect()
                         Catch ex As Exception
 

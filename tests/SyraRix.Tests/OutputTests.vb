@@ -70,7 +70,9 @@ Public Class OutputTests
         Dim intPort As Integer = DeviceProcess.FreePort()
         modMain.Settings = New clsSettings() With {.EnableAdvantexOutput = True, .AdvantexListenPort = intPort, .AdvantexOutputRateMillis = 100}
 
-        Using seaAdvantex As New ScanEmitterAdvantex(),
+        ' The reader manager reports the reader Idle, whatever status an earlier test left.
+        Using rmManager As New ReaderManager(),
+              seaAdvantex As New ScanEmitterAdvantex(),
               tcFirst As New TcpClient("127.0.0.1", intPort),
               tcSecond As New TcpClient("127.0.0.1", intPort)
             ApplicationMessenger.DispatchSharedTagListUpdated({New Tag(TAG_ID, 0)})

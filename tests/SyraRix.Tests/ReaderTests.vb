@@ -66,6 +66,23 @@ Public Class ReaderTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' With nothing listening at the reader's address, each connect fails; the reader keeps
+    ''' trying, and still stops when it is disposed.
+    ''' </summary>
+    <Fact>
+    Public Sub ZebraAndIntermecReadersThatCannotConnectStillStop()
+        For Each rteType As ReaderTypeEnum In {ReaderTypeEnum.ZebraFX7500, ReaderTypeEnum.IntermecIF2}
+            Using mrRecorder As New MessengerRecorder()
+                Dim rmManager As ReaderManager = StartReader(rteType, "127.0.0.1")
+                Assert.True(DeviceProcess.WaitUntil(Function() mrRecorder.HasStatus(ReaderStatusEnum.Connecting), 5000))
+                Thread.Sleep(1500)
+                Assert.True(Task.Run(Sub() rmManager.Dispose()).Wait(10000), rteType.ToString() & " did not stop")
+                Assert.False(mrRecorder.HasStatus(ReaderStatusEnum.Scanning))
+            End Using
+        Next
+    End Sub
+
     <Fact>
     Public Sub IntermecReaderScansTheTagsInRangeOnItsEnabledAntennasOnly()
         Const TAG_OFF As String = "E28011700000000000000C03"
