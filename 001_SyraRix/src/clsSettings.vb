@@ -60,6 +60,9 @@ Public Class clsSettings
 
 #Region " Save "
 
+    ''' <summary>
+    ''' A file that cannot be written throws, so the caller learns that nothing was saved.
+    ''' </summary>
     Public Sub SaveSettings()
         Dim fiFile As New FileInfo(SettingsFile)
 
@@ -78,6 +81,7 @@ Public Class clsSettings
             End Using
             File.Copy(SettingsFile, SettingsBackupFile, True)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -101,7 +105,8 @@ Public Class clsSettings
         End If
 
         If fiFile.Exists Then
-            Using fsStream As New FileStream(fiFile.FullName, FileMode.Open)
+            ' Read access only, so that a user who may only read the shared folder can load it.
+            Using fsStream As New FileStream(fiFile.FullName, FileMode.Open, FileAccess.Read)
                 Dim xsSerilizer As New XmlSerializer(GetType(clsSettings))
                 LoadSettings = xsSerilizer.Deserialize(fsStream)
                 fsStream.Close()

@@ -15,7 +15,7 @@ Partial Class frmMonitor
                 End If
             End If
         Finally
-            MyBase.Dispose(Me.Disposing)
+            MyBase.Dispose(blnDisposing)
         End Try
     End Sub
 

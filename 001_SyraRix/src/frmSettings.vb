@@ -136,7 +136,12 @@ Public Class frmSettings
             Settings.SettingsPasswordMD5 = frmSettingsPassword.HashPassword(Me.txtSettingsPassword.Text)
         End If
 
-        Settings.SaveSettings()
+        ' The changes still take effect when the file cannot be written; the user is told.
+        Try
+            Settings.SaveSettings()
+        Catch ex As Exception
+            MessageBox.Show(Me, "The settings could not be saved: " & ex.Message, "Settings", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
 
         Dim astrAfter() As String = GroupSnapshots()
         Dim aDispatches() As Action = {

@@ -134,6 +134,7 @@ Public Class ProgramTests
             Assert.True(ClickMonitorInTheTrayMenu(Function() Not fMonitor.Visible), "the monitor did not hide from the tray menu")
             uiThread.Run(Sub() uimManager.Dispose())
             Assert.True(fMonitor.IsDisposed, "the monitor is not disposed")
+            Assert.True(lvTags.IsDisposed AndAlso lbLog.IsDisposed, "the monitor's lists are not disposed")
         End Using
     End Sub
 
@@ -194,6 +195,15 @@ Public Class ProgramTests
         csSaved.AntennaEnabled(2) = True
         csSaved.ScanDevices.Add(sdcsSerial)
         csSaved.SaveSettings()
+
+        ' Files that another program holds open for reading are still read, and a save that
+        ' cannot write reports its error.
+        Dim strBackup As String = Path.Combine(clsSettings.AppDataPath, "settings_backup.xml")
+        Using fsMain As New FileStream(strMain, FileMode.Open, FileAccess.Read, FileShare.Read),
+              fsBackup As New FileStream(strBackup, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Assert.Equal("10.1.2.3", clsSettings.LoadSettings().ReaderHost)
+            Assert.ThrowsAny(Of IOException)(Sub() csSaved.SaveSettings())
+        End Using
 
         For Each csLoaded As clsSettings In {clsSettings.LoadSettings(), CorruptMainFileAndLoad(strMain)}
             Assert.Equal(ReaderTypeEnum.ZebraFX7500, csLoaded.ReaderType)
