@@ -35,9 +35,14 @@ Public Class HotkeyManager
 
     Private Sub OnHotKeyPressed()
         ' The setting is flipped and saved before ScanParamsChanged is dispatched, so handlers of
-        ' that event read the new value.
+        ' that event read the new value. A save that fails is logged, and the change is still
+        ' dispatched.
         Settings.EnableScanner = Not Settings.EnableScanner
-        Settings.SaveSettings()
+        Try
+            Settings.SaveSettings()
+        Catch ex As Exception
+            Log.LogError("HotkeyManager", "Failed to save settings", ex)
+        End Try
 
         Log.LogDebug("HotkeyManager", "Hotkey pressed, scanner is now " & If(Settings.EnableScanner, "enabled", "disabled"))
 
@@ -197,7 +202,8 @@ Public Class HotkeyManager
         End Sub
 
         Protected Overrides Sub WndProc(ByRef m As Message)
-            ' Exceptions are swallowed so that MyBase.WndProc always runs for every message.
+            ' Exceptions are logged and go no further, so that MyBase.WndProc always runs for every
+            ' message.
             Try
                 Select Case m.Msg
                     ' This runs before the base call, while the handle is still valid for
@@ -224,7 +230,8 @@ Public Class HotkeyManager
                             hkEntry.Action.Invoke()
                         End If
                 End Select
-            Catch
+            Catch ex As Exception
+                Log.LogError("HotkeyManager", "Hotkey message failed", ex)
             End Try
 
             MyBase.WndProc(m)
@@ -237,6 +244,8 @@ Public Class HotkeyManager
         ''' </summary>
         Protected Overridable Sub Dispose(ByVal disposing As Boolean)
             If Not Me.m_blnDisposed Then
+                ' The shared event would otherwise keep this receiver alive.
+                RemoveHandler Application.ApplicationExit, AddressOf Me.Application_ApplicationExit
                 'Dispose the hotkeys
                 Try
                     DestroyHandle()
