@@ -240,6 +240,9 @@ Public Class DeviceBluetooth
         Catch ex As ObjectDisposedException
             Exit Sub
         Catch ex As Exception
+            ' A read on a stream that the watchdog has since replaced fails too; that stale
+            ' callback must not close the link that is connecting now.
+            If nsStream IsNot m_nsStream Then Exit Sub
             'Reset connection
             InternalCloseDevice()
             If m_csStatus = ConnectionStatus.ConnectedReading Then
@@ -287,8 +290,13 @@ Public Class DeviceBluetooth
     Private Sub SendCommand(ByVal strCommand As String)
         Dim abytSend() As Byte = System.Text.Encoding.ASCII.GetBytes(strCommand & vbCr)
         ' Needs a connected stream. m_nsStream is Nothing before the first connect and after a
-        ' close.
-        m_nsStream.Write(abytSend, 0, abytSend.Length)
+        ' close. A write that fails, on a half-dead link or a stream just cleared, is only logged:
+        ' an unanswered ping then makes the watchdog reset the link.
+        Try
+            m_nsStream.Write(abytSend, 0, abytSend.Length)
+        Catch ex As Exception
+            Log.LogDebug("Bluetooth scanner command failed: " & ex.Message, Nothing)
+        End Try
     End Sub
 
     Protected Overrides Sub OnDispose()
