@@ -225,6 +225,8 @@ Public Class KeyOutput : Implements IDisposable
         Dim hWnd As Integer = GetForegroundWindow()
         Dim timteId As Integer = GetWindowThreadProcessId(hWnd, 0)
         Dim intHKeyLayout As Integer = GetKeyboardLayout(timteId)
+        ' Kept for CreateKeyDown and CreateKeyUp, which map each key to its scan code in it.
+        m_intHKeyLayout = intHKeyLayout
 
         ' For the lock keys the low bit means toggled on. For the modifiers 0x8000 means currently
         ' held.
@@ -295,16 +297,23 @@ Public Class KeyOutput : Implements IDisposable
         'Port this from VB6
         Dim intCharacterCode As Integer = Asc(cCharacter)
         If intCharacterCode < 256 And intCharacterCode > 0 Then
-            Dim intCombined As UShort = VkKeyScanEx(intCharacterCode, intHKeyLayout)
+            Dim intCombined As Short = VkKeyScanEx(intCharacterCode, intHKeyLayout)
+            ' -1 means the layout has no key for the character, so it is typed as an Alt code.
+            If intCombined = -1 Then Return CreateExtendedKeyPress(intCharacterCode)
 
-            ' 0x100 in the high byte means Shift is needed. Only this bit is acted on.
+            ' 0x100 in the high byte means Shift is needed, 0x200 Ctrl and 0x400 Alt; Ctrl and
+            ' Alt together are AltGr.
             If (intCombined And &H100) = &H100 Then
                 lstKeyEvents.Add(CreateKeyDown(Keys.ShiftKey))
             End If
+            If (intCombined And &H200) = &H200 Then lstKeyEvents.Add(CreateKeyDown(Keys.ControlKey))
+            If (intCombined And &H400) = &H400 Then lstKeyEvents.Add(CreateKeyDown(Keys.Menu))
             ' For example, 'A' on a US layout returns &H141, which is Shift plus VK &H41.
             ' CreateKeyDown keeps only the low byte.
             lstKeyEvents.Add(CreateKeyDown(CType(intCombined, Keys)))
             lstKeyEvents.Add(CreateKeyUp(CType(intCombined, Keys)))
+            If (intCombined And &H400) = &H400 Then lstKeyEvents.Add(CreateKeyUp(Keys.Menu))
+            If (intCombined And &H200) = &H200 Then lstKeyEvents.Add(CreateKeyUp(Keys.ControlKey))
             If (intCombined And &H100) = &H100 Then
                 lstKeyEvents.Add(CreateKeyUp(Keys.ShiftKey))
             End If

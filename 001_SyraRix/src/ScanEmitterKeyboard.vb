@@ -364,6 +364,8 @@ Public Class ScanEmitterKeyboard
         hWnd = GetForegroundWindow()
         TID = GetWindowThreadProcessId(hWnd, PID)
         intHKeyLayout = GetKeyboardLayout(TID)
+        ' Kept for CreateKeyDown and CreateKeyUp, which map each key to its scan code in it.
+        m_intHKeyLayout = intHKeyLayout
         ' The low bit of GetKeyState is the toggle state. The high bit (&H8000) means the key is
         ' held down.
         blnCapitalLockState = (GetKeyState(Keys.CapsLock) And &H1) <> 0
@@ -431,20 +433,27 @@ Public Class ScanEmitterKeyboard
     Private Function CreateKeyPress(ByVal cCharacter As Char, ByVal intHKeyLayout As Integer) As List(Of INPUT)
         Dim lstPressKeys As List(Of INPUT)
         Dim intCharacterCode As Integer
-        Dim intVkCode As UShort
+        Dim intVkCode As Short
         lstPressKeys = New List(Of INPUT)()
         intCharacterCode = Asc(cCharacter)
         ' Code 0 and codes of 256 and above produce no events, so such a character is skipped.
         If (intCharacterCode < 256) And (intCharacterCode > 0) Then
             ' The low byte is the virtual-key code and the high byte holds shift flags. On a US
             ' layout, "A" returns &H141: Shift is needed and the key is &H41.
-            intVkCode = CUShort(VkKeyScanEx(CType(intCharacterCode, Byte), intHKeyLayout))
-            ' Only the Shift flag (&H100) is acted on.
+            intVkCode = VkKeyScanEx(CType(intCharacterCode, Byte), intHKeyLayout)
+            ' -1 means the layout has no key for the character, so it is typed as an Alt code.
+            If intVkCode = -1 Then Return CreateExtendedKeyPress(intCharacterCode)
+            ' Shift (&H100), Ctrl (&H200) and Alt (&H400) are held around the key; Ctrl and Alt
+            ' together are AltGr.
             If (intVkCode And &H100) = &H100 Then
                 lstPressKeys.Add(CreateKeyDown(Keys.ShiftKey))
             End If
+            If (intVkCode And &H200) = &H200 Then lstPressKeys.Add(CreateKeyDown(Keys.ControlKey))
+            If (intVkCode And &H400) = &H400 Then lstPressKeys.Add(CreateKeyDown(Keys.Menu))
             lstPressKeys.Add(CreateKeyDown(CType(intVkCode, Keys)))
             lstPressKeys.Add(CreateKeyUp(CType(intVkCode, Keys)))
+            If (intVkCode And &H400) = &H400 Then lstPressKeys.Add(CreateKeyUp(Keys.Menu))
+            If (intVkCode And &H200) = &H200 Then lstPressKeys.Add(CreateKeyUp(Keys.ControlKey))
             If (intVkCode And &H100) = &H100 Then
                 lstPressKeys.Add(CreateKeyUp(Keys.ShiftKey))
             End If
