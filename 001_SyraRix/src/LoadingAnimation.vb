@@ -345,6 +345,10 @@ Public Class LoadingAnimation
 
             Dim i As Integer
 
+            ' The step is read once, since the timer may change it on another thread while the
+            ' bars of this frame are drawn
+            Dim intAnimationStep As Integer = m_intAnimationStep
+
             ' Create a graphic path that represents the shape of one particle
             ' Rendering is done with transformations that act within a 2x2 
             ' world box
@@ -397,6 +401,9 @@ Public Class LoadingAnimation
                             ' round circle is rendered regardless the control size
                             If m_blnPropFixedAspect = True Then
 
+                                ' Release the previous bar's matrix before it is replaced
+                                particleMatrix.Dispose()
+
                                 ' Calculate the square that will render the spinner
                                 ' The control size is divided by two since each bar
                                 ' unit has a dimension (width/height) of 2 pixels
@@ -431,6 +438,9 @@ Public Class LoadingAnimation
 
                             Else
 
+                                ' Release the previous bar's matrix before it is replaced
+                                particleMatrix.Dispose()
+
                                 ' Calculate the rotation transformation for each spinner
                                 ' length. Note that a default bar has a height of 2 pixels
                                 particleMatrix = New Matrix(New RectangleF(-1, -1, 2, 2), _
@@ -443,7 +453,7 @@ Public Class LoadingAnimation
                             ' secundary transformation rotates the current angle 
                             ' based upon the current animation step
                             particleMatrix.Rotate(((CSng(i) / CSng(m_intPropNumBars)) * 360.0F) + _
-                                ((CSng(m_intAnimationStep) / CSng(m_intPropNumBars)) * 360.0F))
+                                ((CSng(intAnimationStep) / CSng(m_intPropNumBars)) * 360.0F))
 
                             ' Append the transformation matrix to the graphics object
                             g.Transform = particleMatrix
@@ -455,6 +465,10 @@ Public Class LoadingAnimation
                     Next i
                 End Using
             End If
+
+            ' Release the last matrix and the path of this frame
+            particleMatrix.Dispose()
+            particleGraphicsPath.Dispose()
         End If
     End Sub
 
@@ -469,6 +483,12 @@ Public Class LoadingAnimation
     ''' </remarks>
     ''' --------------------------------------------------------------------------------
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+
+        ' Stop the timer, which would otherwise go on firing and keep this control alive
+        If (Not m_tTimer Is Nothing) Then
+            m_tTimer.Dispose()
+            m_tTimer = Nothing
+        End If
 
         ' Check whether the backbuffer is defined
         If (Not m_bBackBuffer Is Nothing) Then

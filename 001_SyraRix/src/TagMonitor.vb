@@ -25,8 +25,8 @@ Public Class TagMonitor : Implements IDisposable
         Set(ByVal blnHide As Boolean)
             'Check for change in state.
             If blnHide <> Me.m_blnVisible Then
-                ' The field changes even when no form exists yet. The form itself is only updated
-                ' on its own thread.
+                ' The field changes even when no form exists yet; the monitor thread applies it once
+                ' it has made the form. The form itself is only updated on its own thread.
                 Me.m_blnVisible = blnHide
                 Try
                     ' Use Try/Catch to allow invoking even if form window is hidden (exiting)
@@ -69,9 +69,12 @@ Public Class TagMonitor : Implements IDisposable
             ' Reading Handle creates the window now, so BeginInvoke from other threads works
             ' before the form is ever shown.
             Dim hwndForceHandle = Me.m_fMonitor.Handle
+            ' A Visible set before the form existed is applied now.
+            Me.m_fMonitor.Visible = Me.m_blnVisible
 
-            ' Run form instance in Monitor Thread
-            Application.Run()
+            ' Run form instance in Monitor Thread, unless Dispose came before the form did and so
+            ' posted no exit.
+            If Not Me.m_blnDisposed Then Application.Run()
 
             ' Cleanup
             Me.m_fMonitor.Dispose()
