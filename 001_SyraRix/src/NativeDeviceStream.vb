@@ -19,7 +19,7 @@ Public Class NativeDeviceStream
     Private m_blnDisposed As Boolean ' Have we been disposed of?
     Public Overrides ReadOnly Property CanRead() As Boolean
         Get
-            Return Not m_sfhHandle.IsClosed AndAlso Not m_sfhHandle.IsInvalid
+            Return m_sfhHandle IsNot Nothing AndAlso Not m_sfhHandle.IsClosed AndAlso Not m_sfhHandle.IsInvalid
         End Get
     End Property
 
@@ -32,7 +32,7 @@ Public Class NativeDeviceStream
 
     Public Overrides ReadOnly Property CanWrite() As Boolean
         Get
-            Return Not m_sfhHandle.IsClosed AndAlso Not m_sfhHandle.IsInvalid
+            Return m_sfhHandle IsNot Nothing AndAlso Not m_sfhHandle.IsClosed AndAlso Not m_sfhHandle.IsInvalid
         End Get
     End Property
 
@@ -131,6 +131,9 @@ Public Class NativeDeviceStream
                                 ' A timed-out read returns 0 bytes rather than throwing,
                                 ' unlike Write, which throws TimeoutException.
                                 Native.CancelIoEx(m_sfhHandle, m_oOverlapRead) ' Cancel the read operation
+                                ' The cancelled read owns the pinned buffer until it ends, so its end
+                                ' is waited for; a read that completed first returns its bytes.
+                                If Native.GetOverlappedResult(m_sfhHandle, m_oOverlapRead, intRet, True) Then Return intRet
                                 Return 0
                             End If
                         Case Else ' Any other error is an exception
@@ -168,7 +171,8 @@ Public Class NativeDeviceStream
                 Return intRet
             End If
         Catch
-            Return 0
+            ' A failed read reaches the caller, so it is not taken for an empty one.
+            Throw
         Finally
             ' Runs after every Return as well, so the buffer is unpinned on all exits.
             gchBuffer.Free() ' Release the pinning of the buffer
@@ -222,6 +226,12 @@ Public Class NativeDeviceStream
                                     Throw New Win32Exception(intError)
                                 Else ' Timeout
                                     Native.CancelIoEx(m_sfhHandle, m_oOverlapWrite) ' Cancel the write operation
+                                    ' The cancelled write reads the pinned buffer until it ends, so
+                                    ' its end is waited for; a write that completed first counts.
+                                    If Native.GetOverlappedResult(m_sfhHandle, m_oOverlapWrite, intNumSent, True) Then
+                                        intTotalWritten += intNumSent
+                                        Continue While
+                                    End If
                                     ' Bytes written by earlier loop passes are not reported
                                     ' when the timeout is thrown.
                                     Throw New TimeoutException("Timed out writing to device")
@@ -266,10 +276,12 @@ Public Class NativeDeviceStream
                     ' as it is.
                     Native.CancelIoEx(m_sfhHandle, m_oOverlapRead)
                 Else     ' In synchronous mode, we instead call CancelSynchronousIo from some tread to cancel the read
-                    If m_sfhThreadHandle IsNot Nothing AndAlso Not m_sfhThreadHandle.IsClosed AndAlso Not m_sfhThreadHandle.IsInvalid Then
+                    ' Read once, since the reading thread clears the field when its read ends.
+                    Dim sfhThreadHandle As SafeFileHandle = m_sfhThreadHandle
+                    If sfhThreadHandle IsNot Nothing AndAlso Not sfhThreadHandle.IsClosed AndAlso Not sfhThreadHandle.IsInvalid Then
                         ' m_sfhThreadHandle is set only while a blocking Read is running, so
                         ' this only fires while a read is in progress.
-                        Native.CancelSynchronousIo(m_sfhThreadHandle.DangerousGetHandle)
+                        Native.CancelSynchronousIo(sfhThreadHandle.DangerousGetHandle)
                     End If
 
                 End If
