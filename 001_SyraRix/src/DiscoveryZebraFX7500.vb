@@ -14,7 +14,13 @@ Public Class DiscoveryZebraFX7500
         ' answer.
         findCriteria.ContractTypeNames.Add(New XmlQualifiedName("ISO24791-3", "http://standards.iso.org/iso/24791-3/2009/rdmp"))
         ' Find blocks until the search duration elapses, which defaults to 20 seconds.
-        Dim findResponse As FindResponse = discoveryClient.Find(findCriteria)
+        Dim findResponse As FindResponse
+        Try
+            findResponse = discoveryClient.Find(findCriteria)
+        Finally
+            ' Closes the client and its UDP channel, also after a Find that failed.
+            DirectCast(discoveryClient, IDisposable).Dispose()
+        End Try
 
         For Each metadata As EndpointDiscoveryMetadata In findResponse.Endpoints
             For Each listeningAddress As Uri In metadata.ListenUris
