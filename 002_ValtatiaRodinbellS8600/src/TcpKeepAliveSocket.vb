@@ -32,8 +32,11 @@ Friend Class TcpKeepAliveSocket
     End Sub
 
     Public Overrides Sub Disconnect()
-        ' Reuse is requested so Connect can be called again on the same socket.
-        If m_sSocket.Connected Then m_sSocket.Disconnect(True)
+        ' A socket that was disconnected cannot Connect again to the same endpoint, so a new one
+        ' takes its place for the next Connect.
+        If m_sSocket.Connected Then m_sSocket.Disconnect(False)
+        m_sSocket.Dispose()
+        m_sSocket = New Socket(m_iepRemoteEndpoint.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
     End Sub
 
     ''' <summary>
