@@ -397,12 +397,12 @@ Public Class LoadingAnimation
                             System.Drawing.Color.FromArgb(CInt(Int(((CSng(i) / CSng(m_intPropNumBars)) * 255.0F))), _
                             ForeColor))
 
+                            ' Release the previous bar's matrix before it is replaced
+                            particleMatrix.Dispose()
+
                             ' When the Fixed Aspect property is enabled, a perfectly
                             ' round circle is rendered regardless the control size
                             If m_blnPropFixedAspect = True Then
-
-                                ' Release the previous bar's matrix before it is replaced
-                                particleMatrix.Dispose()
 
                                 ' Calculate the square that will render the spinner
                                 ' The control size is divided by two since each bar
@@ -437,9 +437,6 @@ Public Class LoadingAnimation
                                          New PointF(intOffsetX, intOffsetY + intSquareSize)})
 
                             Else
-
-                                ' Release the previous bar's matrix before it is replaced
-                                particleMatrix.Dispose()
 
                                 ' Calculate the rotation transformation for each spinner
                                 ' length. Note that a default bar has a height of 2 pixels

@@ -9,6 +9,10 @@ Public MustInherit Class Reader
 
     Protected Const NUM_ANTENNAS As Integer = 4
     Protected Const QUERY_INTERVAL As Integer = 100
+    ''' <summary>
+    ''' Milliseconds a reader thread waits after an error before it connects again.
+    ''' </summary>
+    Protected Const RETRY_INTERVAL As Integer = 1000
 
     ''' <summary>
     ''' Percent scale, from 0 to 100, as used by the field strength calculation.

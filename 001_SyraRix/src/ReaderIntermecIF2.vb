@@ -11,8 +11,6 @@ Public Class ReaderIntermecIF2
     ''' </summary>
     Private WithEvents m_brReader As BRIReader
 
-    Private Const RETRY_INTERVAL As Integer = 1000
-
     ''' <summary>
     ''' False when no antenna is enabled or reading failed to start; tag events are ignored
     ''' while it is False.

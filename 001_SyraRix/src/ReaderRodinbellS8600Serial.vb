@@ -11,7 +11,6 @@ Public Class ReaderRodinbellS8600Serial
 
     Private Const BAUD_RATE As Integer = 115200
     Private Const MAX_OUTPUT_POWER_DBM As Integer = 33
-    Private Const RETRY_INTERVAL As Integer = 1000
 
     Private m_strPort As String
 

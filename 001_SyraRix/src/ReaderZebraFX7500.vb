@@ -12,7 +12,6 @@ Partial Public Class ReaderZebraFX7500
     Private m_mreThreadExited As ManualResetEvent
     Private m_strReaderHost As String
     Private m_lstTagList As List(Of Tag)
-    Private Const RETRY_INTERVAL As Integer = 1000
 
     ''' <summary>
     ''' Events are created once and live until Destroy. The scanner thread waits on them across
