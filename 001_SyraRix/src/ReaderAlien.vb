@@ -78,7 +78,7 @@ Public Class ReaderAlien
                 ' The first tick comes after 100 ms, then one every 100 ms. Ticks only set an
                 ' auto-reset event, so several ticks during a slow scan merge into one pending
                 ' scan instead of queuing.
-                m_tScanTimer = New Timer(AddressOf ScanTimerCallback, Nothing, 100, 100)
+                m_tScanTimer = New Timer(AddressOf ScanTimerCallback, Nothing, QUERY_INTERVAL, QUERY_INTERVAL)
             End If
         End SyncLock
     End Sub
@@ -191,7 +191,7 @@ Public Class ReaderAlien
                             Status = ReaderStatusEnum.FailedToConnect
                             ' A failed connect is retried every second with no limit. An exit
                             ' request is only seen at the top of the loop, after the pause.
-                            Thread.Sleep(1000)
+                            Thread.Sleep(RETRY_INTERVAL)
                             Continue While
                         End If
 

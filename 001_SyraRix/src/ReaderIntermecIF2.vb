@@ -100,14 +100,14 @@ Public Class ReaderIntermecIF2
                                 Me.m_areRequestReconfigure,
                                 Me.m_mreThreadExit
                             },
-                            100)
-                            Case Is = 0
+                            QUERY_INTERVAL)
+                            Case 0
                                 Exit Do
 
-                            Case Is = 1
+                            Case 1
                                 Me.m_blnEnableScan = Me.ConfigureAntennas()
 
-                            Case Is = 2
+                            Case 2
                                 blnExit = True
                                 Exit Do
 

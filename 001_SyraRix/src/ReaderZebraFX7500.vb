@@ -86,7 +86,7 @@ Partial Public Class ReaderZebraFX7500
                             ' The array order fixes the indices: 0 is reconnect and 1 is exit. A
                             ' 100 ms timeout returns WaitHandle.WaitTimeout, so OnScanLoopComplete
                             ' runs about every 100 ms while scanning.
-                            intEvent = WaitHandle.WaitAny(New WaitHandle() {m_areReconnect, m_mreThreadExit}, 100)
+                            intEvent = WaitHandle.WaitAny(New WaitHandle() {m_areReconnect, m_mreThreadExit}, QUERY_INTERVAL)
                             If intEvent = 0 Then
                                 Exit Do
                             ElseIf intEvent = 1 Then

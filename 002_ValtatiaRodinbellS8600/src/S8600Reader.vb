@@ -171,10 +171,10 @@ Public Class S8600Reader
     ''' Antennas run in order 0 to 3: each is set as working antenna, then inventoried. Tags
     ''' arrive through TagDiscovered on the calling thread before this returns.
     ''' </summary>
-    Public Sub PerformInventory(aeAntenaas As AntennaEnum)
+    Public Sub PerformInventory(aeAntennas As AntennaEnum)
         For intAntenna As Integer = 0 To 3
             ' Bit n selects antenna n, e.g. Antenna2 is 4 = 2^2.
-            If (aeAntenaas And CLng(Math.Pow(2, intAntenna))) <> 0 Then
+            If (aeAntennas And CLng(Math.Pow(2, intAntenna))) <> 0 Then
                 SetWorkingAntenna(intAntenna)
                 RunInventoryCommand()
             End If
@@ -213,9 +213,9 @@ Public Class S8600Reader
             ' Replies are told apart by payload length: 1 byte is a status, 7 bytes ends the
             ' pass, 8 or more is one tag. Other lengths are skipped.
             If rpPacket.Data.Length = 1 Then
-                ' 34 is &H22, AntennaMissingError. It ends this antenna's pass without
-                ' throwing, so the remaining antennas still run.
-                If rpPacket.Data(0) = 34 Then
+                ' AntennaMissingError ends this antenna's pass without throwing, so the
+                ' remaining antennas still run.
+                If rpPacket.Data(0) = ErrorCodeEnum.AntennaMissingError Then
                     Exit While
                 Else
                     HandleReaderError(CommandEnum.CmdEpcSetCustomizedSessionTargetInventory, rpPacket)
