@@ -5,7 +5,7 @@ Imports System.Xml
 
 Public Class DiscoveryZebraFX7500
     Public Shared Function SendDiscovery() As List(Of System.Net.IPAddress)
-        Dim l As New List(Of IPAddress)
+        Dim lstAddresses As New List(Of IPAddress)
 
         Dim discoveryClient As New DiscoveryClient(New UdpDiscoveryEndpoint(DiscoveryVersion.WSDiscoveryApril2005))
         Dim findCriteria As New FindCriteria()
@@ -26,10 +26,10 @@ Public Class DiscoveryZebraFX7500
             For Each listeningAddress As Uri In metadata.ListenUris
                 ' The host must be a literal IP address, or Parse throws. One entry is added
                 ' per listen URI.
-                l.Add(IPAddress.Parse(listeningAddress.Host))
+                lstAddresses.Add(IPAddress.Parse(listeningAddress.Host))
             Next
         Next
 
-        Return l
+        Return lstAddresses
     End Function
 End Class

@@ -98,7 +98,7 @@ Public Class HotkeyManager
         Private Const MOD_WIN As Integer = &H8
 
         <DllImport("user32.dll")>
-        Private Shared Function RegisterHotKey(hWnd As IntPtr, id As Integer, fsModifiers As Integer, vlc As Integer) As Boolean
+        Private Shared Function RegisterHotKey(hWnd As IntPtr, id As Integer, fsModifiers As Integer, vk As Integer) As Boolean
         End Function
 
         <DllImport("user32.dll")>

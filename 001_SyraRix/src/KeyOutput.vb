@@ -223,8 +223,8 @@ Public Class KeyOutput : Implements IDisposable
 
         'Get the layout.
         Dim hWnd As Integer = GetForegroundWindow()
-        Dim timteId As Integer = GetWindowThreadProcessId(hWnd, 0)
-        Dim intHKeyLayout As Integer = GetKeyboardLayout(timteId)
+        Dim intThreadId As Integer = GetWindowThreadProcessId(hWnd, 0)
+        Dim intHKeyLayout As Integer = GetKeyboardLayout(intThreadId)
         ' Kept for CreateKeyDown and CreateKeyUp, which map each key to its scan code in it.
         m_intHKeyLayout = intHKeyLayout
 

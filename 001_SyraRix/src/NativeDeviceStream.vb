@@ -66,14 +66,14 @@ Public Class NativeDeviceStream
         End If
         ' The error code is captured straight after CreateFileW, before Dispose or any other
         ' call can overwrite it.
-        Dim lngError As Integer = Marshal.GetLastWin32Error()
+        Dim intError As Integer = Marshal.GetLastWin32Error()
         If m_sfhHandle.IsInvalid Then
             ' The invalid handle is released and cleared so that a later Close finds nothing
             ' to cancel or close.
             m_sfhHandle.Dispose()
             m_sfhHandle = Nothing
 
-            Throw New Win32Exception(lngError)
+            Throw New Win32Exception(intError)
         End If
 
         ' The events exist only in overlapped mode. The blocking paths never touch them.

@@ -7,7 +7,7 @@ Public Class OutputManager
     Implements IDisposable
 
     Private m_sekEmitterKeyboard As ScanEmitterKeyboard
-    Private m_sekEmitterAdvantex As ScanEmitterAdvantex
+    Private m_seaEmitterAdvantex As ScanEmitterAdvantex
     Private m_sefEmitterFile As ScanEmitterFile
 
     Private m_blnDisposed As Boolean
@@ -18,7 +18,7 @@ Public Class OutputManager
         ' If the Advantex emitter fails to construct, the error is ignored and the field stays
         ' Nothing. The other two emitters are still created, and Dispose skips the Nothing field.
         Try
-            m_sekEmitterAdvantex = New ScanEmitterAdvantex()
+            m_seaEmitterAdvantex = New ScanEmitterAdvantex()
         Catch ex As Exception
         End Try
 
@@ -36,9 +36,9 @@ Public Class OutputManager
                     m_sekEmitterKeyboard = Nothing
                 End If
 
-                If m_sekEmitterAdvantex IsNot Nothing Then
-                    m_sekEmitterAdvantex.Dispose()
-                    m_sekEmitterAdvantex = Nothing
+                If m_seaEmitterAdvantex IsNot Nothing Then
+                    m_seaEmitterAdvantex.Dispose()
+                    m_seaEmitterAdvantex = Nothing
                 End If
 
                 If m_sefEmitterFile IsNot Nothing Then

@@ -177,8 +177,6 @@ Public MustInherit Class Reader
             ' Calculate lease fraction
 
             Try
-                intIndex = 0
-
                 For Each tCurrent As Tag In Me.m_lstTagList
                     ' With a lifetime of 2000 ms and a tag last seen 1500 ms ago, this gives
                     ' 500 ms and a decay of 0.25.

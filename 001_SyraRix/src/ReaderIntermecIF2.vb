@@ -161,7 +161,7 @@ Public Class ReaderIntermecIF2
 
         ' Caluclate field strength
 
-        Dim sngPowerScal As Single = CSng(Math.Log10(1 + (Me.m_intAntennaPower / 100.0F) * 9))
+        Dim sngPowerScale As Single = CSng(Math.Log10(1 + (Me.m_intAntennaPower / 100.0F) * 9))
 
         ' Held so the enable flags cannot change while the sequence is built.
         SyncLock Me
@@ -175,7 +175,7 @@ Public Class ReaderIntermecIF2
                     ' 11.1, truncated to 11, so 26. Power 0 gives 15. Values above 100 are
                     ' capped at 30.
                     aintFieldStrengthDbMs(intAntenna) =
-                        Math.Min(Math.Max(Int(sngPowerScal * FIELD_STRENGTH_RANGE), 0.0F), FIELD_STRENGTH_RANGE) +
+                        Math.Min(Math.Max(Int(sngPowerScale * FIELD_STRENGTH_RANGE), 0.0F), FIELD_STRENGTH_RANGE) +
                         FIELD_STRENGTH_MIN_DBM
                 Else
                     ' Disabled antennas are left at the minimum strength.

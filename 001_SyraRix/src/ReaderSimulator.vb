@@ -17,7 +17,7 @@ Public Class ReaderSimulator
         End Sub
     End Class
 
-    Private m_lstTagCacge As New List(Of TagCacheEntry)
+    Private m_lstTagCache As New List(Of TagCacheEntry)
 
     Private m_rRandom As Random
 
@@ -35,7 +35,7 @@ Public Class ReaderSimulator
             abytTagID = {&HE2, &H80, &H11, &H70, 0, 0, 0, 0, 0, 0, 0, 0}
 
             Array.Copy(abytTagSuffix, 0, abytTagID, 6, 6)
-            Me.m_lstTagCacge.Add(New TagCacheEntry(abytTagID))
+            Me.m_lstTagCache.Add(New TagCacheEntry(abytTagID))
         Next
     End Sub
 
@@ -54,7 +54,7 @@ Public Class ReaderSimulator
         Dim lstTagIDs As New List(Of Byte())
 
         Try
-            For Each tceCurrent As TagCacheEntry In Me.m_lstTagCacge
+            For Each tceCurrent As TagCacheEntry In Me.m_lstTagCache
                 If tceCurrent.Countdown > 0 Then
                     tceCurrent.Countdown -= 1
                     lstTagIDs.Add(tceCurrent.TagID)

@@ -320,7 +320,7 @@ Public Class ScanEmitterKeyboard
                 ' events take 80 ms at 10 ms, plus any lock and modifier events.
                 If intInterCharacterDelay > 0 Then
                     For Each eventKey As INPUT In lstKeyEvents
-                        SendInput(CType(1, System.UInt32), eventKey, CType(Marshal.SizeOf(eventKey), System.UInt32))
+                        SendInput(1, eventKey, Marshal.SizeOf(eventKey))
                         If intInterCharacterDelay > 0 Then
                             Thread.Sleep(intInterCharacterDelay)
                         End If
@@ -328,7 +328,7 @@ Public Class ScanEmitterKeyboard
                 Else
                     ' With no delay, the whole list is one SendInput call. Windows inserts it
                     ' serially, with no user input interleaved.
-                    SendInput(CType(lstKeyEvents.Count, System.UInt32), lstKeyEvents.ToArray(), CType(Marshal.SizeOf(lstKeyEvents.Item(0)), System.UInt32))
+                    SendInput(lstKeyEvents.Count, lstKeyEvents.ToArray(), Marshal.SizeOf(lstKeyEvents.Item(0)))
                 End If
             End If
             ' The pause runs even when the list is empty. It sets the minimum gap before the next

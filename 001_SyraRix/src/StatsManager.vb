@@ -78,7 +78,7 @@ Public Class StatsManager
             If m_dicTagCache.ContainsKey(uintHash) Then
                 m_dicTagCache(uintHash).Add(abytTagID)
             Else
-                m_dicTagCache.Add(uintHash, New List(Of Byte()) From {(abytTagID)})
+                m_dicTagCache.Add(uintHash, New List(Of Byte()) From {abytTagID})
             End If
         End Sub
 

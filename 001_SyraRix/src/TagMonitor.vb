@@ -22,15 +22,15 @@ Public Class TagMonitor : Implements IDisposable
         Get
             Return Me.m_blnVisible
         End Get
-        Set(ByVal blnHide As Boolean)
+        Set(ByVal blnVisible As Boolean)
             'Check for change in state.
-            If blnHide <> Me.m_blnVisible Then
+            If blnVisible <> Me.m_blnVisible Then
                 ' The field changes even when no form exists yet; the monitor thread applies it once
                 ' it has made the form. The form itself is only updated on its own thread.
-                Me.m_blnVisible = blnHide
+                Me.m_blnVisible = blnVisible
                 Try
                     ' Use Try/Catch to allow invoking even if form window is hidden (exiting)
-                    If Me.m_fMonitor IsNot Nothing Then Me.m_fMonitor.BeginInvoke(Sub() Me.m_fMonitor.Visible = blnHide)
+                    If Me.m_fMonitor IsNot Nothing Then Me.m_fMonitor.BeginInvoke(Sub() Me.m_fMonitor.Visible = blnVisible)
                 Catch
                 End Try
             End If

@@ -54,7 +54,7 @@ Public Class VisualStudioLogListener
     End Sub
 
     Private Sub BuildException(ByVal lstLines As List(Of String), ByVal strPrefix As String, ByVal intIndentSize As Integer, ByVal ex As Exception)
-        Dim intCInt As Integer = intIndentSize + 4
+        Dim intNestedIndentSize As Integer = intIndentSize + 4
 
         AddText(lstLines, strPrefix, intIndentSize, "Exception: " & ex.GetType.Name & ": " & ex.Message)
         AddText(lstLines, strPrefix, intIndentSize, "Message: " & ex.Message)
@@ -66,13 +66,13 @@ Public Class VisualStudioLogListener
             ' Splits only on CRLF and drops empty lines, so a lone LF stays inside one output
             ' line.
             For Each strTraceLine As String In ex.StackTrace.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
-                AddText(lstLines, strPrefix, intCInt, strTraceLine)
+                AddText(lstLines, strPrefix, intNestedIndentSize, strTraceLine)
             Next
         End If
 
         If ex.InnerException IsNot Nothing Then
             AddText(lstLines, strPrefix, intIndentSize, "Inner exception:")
-            BuildException(lstLines, strPrefix, intCInt, ex.InnerException)
+            BuildException(lstLines, strPrefix, intNestedIndentSize, ex.InnerException)
         End If
     End Sub
 

@@ -107,13 +107,13 @@ Public Class frmDeviceSerialConfig
     End Sub
 
     Private Function SaveForm() As Boolean
-        Dim i As Integer
+        Dim intBaudRate As Integer
         Dim eParity As IO.Ports.Parity
         Dim eStopBits As IO.Ports.StopBits
 
         ' Baud rate is free text, so it is parsed here. Parity and stop bits are parsed back from
         ' their enum names.
-        If Integer.TryParse(Me.cmbBaudRate.Text, i) _
+        If Integer.TryParse(Me.cmbBaudRate.Text, intBaudRate) _
             AndAlso [Enum].TryParse(Me.cmbParity.Text, eParity) _
             AndAlso [Enum].TryParse(Me.cmbStopBits.Text, eStopBits) Then
 
@@ -121,7 +121,7 @@ Public Class frmDeviceSerialConfig
 
             Me.m_sdcsConfig.Name = Me.txtName.Text
             Me.m_sdcsConfig.ComPort = Me.cmbPort.Text
-            Me.m_sdcsConfig.BaudRate = i
+            Me.m_sdcsConfig.BaudRate = intBaudRate
             Me.m_sdcsConfig.DataBits = CInt(Me.cmbDataBits.Text)
             Me.m_sdcsConfig.Parity = eParity
             Me.m_sdcsConfig.StopBits = eStopBits
