@@ -170,9 +170,6 @@ Public Class NativeDeviceStream
 
                 Return intRet
             End If
-        Catch
-            ' A failed read reaches the caller, so it is not taken for an empty one.
-            Throw
         Finally
             ' Runs after every Return as well, so the buffer is unpinned on all exits.
             gchBuffer.Free() ' Release the pinning of the buffer

@@ -70,19 +70,15 @@ Public Class clsSettings
             fiFile.Directory.Create()
         End If
 
-        Try
-            ' FileMode.Create truncates the existing file, so the backup is copied only after a
-            ' complete write and keeps the last good settings if this step fails.
-            Using fsStream As New FileStream(fiFile.FullName, FileMode.Create)
-                Dim xsSerializer As New XmlSerializer(GetType(clsSettings))
-                xsSerializer.Serialize(fsStream, Me)
-                fsStream.Flush()
-                fsStream.Close()
-            End Using
-            File.Copy(SettingsFile, SettingsBackupFile, True)
-        Catch ex As Exception
-            Throw
-        End Try
+        ' FileMode.Create truncates the existing file, so the backup is copied only after a
+        ' complete write and keeps the last good settings if this step fails.
+        Using fsStream As New FileStream(fiFile.FullName, FileMode.Create)
+            Dim xsSerializer As New XmlSerializer(GetType(clsSettings))
+            xsSerializer.Serialize(fsStream, Me)
+            fsStream.Flush()
+            fsStream.Close()
+        End Using
+        File.Copy(SettingsFile, SettingsBackupFile, True)
     End Sub
 
     ''' <summary>
